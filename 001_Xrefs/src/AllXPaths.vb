@@ -6,6 +6,7 @@ Imports Teigha.GraphicsInterface
 Imports Teigha.Colors
 Imports System.Windows.Forms
 
+Namespace Global.FENROTOR.FixRefs.Core
 Public Class AllXPaths
 
     ''' <summary>
@@ -194,6 +195,38 @@ Public Class AllXPaths
         End Try
         If Not tr Is AmbientTransaction Then tr.Dispose()
         Return dicout
+    End Function
+    ''' <summary>
+    ''' Every data link of the drawing
+    ''' </summary>
+    ''' <param name="dwgdata"></param>
+    ''' <returns></returns>
+    Public Shared Function AllDataLinks(dwgdata As Database) As List(Of DataLink)
+        Dim listout As New List(Of DataLink)
+
+        Dim tr As Transaction
+        If AmbientTransaction Is Nothing OrElse AmbientTransaction.IsDisposed Then
+            tr = dwgdata.TransactionManager.StartTransaction()
+        Else
+            tr = AmbientTransaction
+        End If
+        Try
+            ' A drawing without data links has no data link dictionary.
+            If dwgdata.DataLinkDictionaryId.IsNull = False Then
+                Dim linkDict As DBDictionary = tr.GetObject(dwgdata.DataLinkDictionaryId, OpenMode.ForRead)
+                For Each entry As DBDictionaryEntry In linkDict
+                    Dim dl As DataLink = TryCast(tr.GetObject(entry.Value, OpenMode.ForRead), DataLink)
+                    If dl IsNot Nothing Then
+                        listout.Add(dl)
+                    End If
+                Next
+            End If
+        Catch ex As System.Exception
+            If Not tr Is AmbientTransaction Then tr.Dispose()
+            Throw ex
+        End Try
+        If Not tr Is AmbientTransaction Then tr.Dispose()
+        Return listout
     End Function
     ''' <summary>
     ''' return référence
@@ -452,3 +485,4 @@ Public Class AllXPaths
         raster = rimDup
     End Sub
 End Class
+End Namespace

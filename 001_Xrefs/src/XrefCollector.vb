@@ -9,7 +9,7 @@ Imports JTBW_AutoCAD
 Imports Teigha
 Imports Teigha.GraphicsInterface
 
-Imports FPT = FilePathTool.RelativePathFormat
+Imports FPT = FENROTOR.FixRefs.Core.FilePathTool.RelativePathFormat
 Friend Class XrefCollector
     ''' <summary>
     ''' Shared, so the setting applies to every collector.

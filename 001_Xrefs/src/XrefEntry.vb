@@ -539,7 +539,7 @@ Friend Class XrefEntry
         If XrefName <> StringTable.GetString8() AndAlso XrefName.ToUpper() <> OriginalName.ToUpper() Then
           AllXPaths.RenameTo(XrefName, underlay)
           XrefHandle = underlay.Handle.ToString()
-          XrefCollector.SetLoggingEnabled(True)
+          XrefCollector.LoggingEnabled = True
         End If
         If StatusMessage = StringTable.GetString8() Then
           StatusMessage = StringTable.GetString12()

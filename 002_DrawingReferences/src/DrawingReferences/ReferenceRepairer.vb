@@ -2,7 +2,7 @@ Imports Autodesk.AutoCAD.ApplicationServices
 Imports Autodesk.AutoCAD.DatabaseServices
 Imports Autodesk.AutoCAD.DataExtraction
 Imports Autodesk.AutoCAD.Runtime
-Imports PELREDEX_AutoCAD
+Imports JTBW_AutoCAD
 Imports FENROTOR.FixRefs.Core
 Imports App.Strings
 
@@ -163,7 +163,7 @@ Namespace DrawingReferences
 			Dim isFileReadOnly As Boolean = IsFileLocked(path)
 			Dim lck As DocumentLock
 			Try
-				drawingDatabase = PELREDEX_AutoCAD.Commons1.OpenDwgAsHiddenDatabase(path, originalDocument)
+				drawingDatabase = JTBW_AutoCAD.Commons1.OpenDwgAsHiddenDatabase(path, originalDocument)
 			Catch ex As Exception
 				ErrorMessage = ex.Message
 				Exit Sub
@@ -176,7 +176,7 @@ Namespace DrawingReferences
 			End If
 			If originalDocument IsNot Nothing Then lck = originalDocument.LockDocument()
 			Using tr As Transaction = drawingDatabase.TransactionManager.StartTransaction()
-				AllXPaths.ch = tr
+				AllXPaths.AmbientTransaction = tr
 				Try
 					LoadAllReferences()
 				Catch ex As Exception
@@ -255,7 +255,7 @@ Namespace DrawingReferences
 				Catch ex As Exception
 					ErrorMessage &= StringTable.GetString54() & ex.Message
 				End Try
-				AllXPaths.ch = Nothing
+				AllXPaths.AmbientTransaction = Nothing
 			End Using
 			' If the drawing was open, only the document lock is released. Otherwise the database
 			' opened for this scan is disposed.
@@ -297,7 +297,7 @@ Namespace DrawingReferences
 			'Para saber si realmente hay que hacer algo
 			For Each X As Dictionary(Of String, XrefReference) In New Dictionary(Of String, XrefReference)() {DataLinkEntries, XrefEntries, UnderlayEntries, RasterImageEntries, OtherEntries, FileEntries}
 				For Each Q As XrefReference In X.Values
-					If Q.HasChanges Then
+					If Q.NeedsFixing Then
 						modded = True
 						Exit For
 					End If
@@ -312,7 +312,7 @@ Namespace DrawingReferences
 			End If
 			Dim original_document As Document = Nothing
 			Try
-				drawingDatabase = PELREDEX_AutoCAD.Commons1.OpenDwgAsHiddenDatabase(FilePath, original_document)
+				drawingDatabase = JTBW_AutoCAD.Commons1.OpenDwgAsHiddenDatabase(FilePath, original_document)
 				' Keeps the existing preview image instead of regenerating it on save.
 				drawingDatabase.RetainOriginalThumbnailBitmap = True
 			Catch ex As Exception
@@ -330,7 +330,7 @@ Namespace DrawingReferences
 			' files as they are now.
 			drawingDatabase.ResolveXrefs(True, True)
 			Using tr
-				AllXPaths.ch = tr
+				AllXPaths.AmbientTransaction = tr
 				Dim Q As XrefReference
 				Try
 					LoadAllReferences()
@@ -352,7 +352,7 @@ Namespace DrawingReferences
 							dataLinksChanged = True
 						End If
 					Catch ex As Exception
-						PELREDEX_AutoCAD.Commons1.ThisEditor.WriteMessage(StringTable.GetString55() & ex.Message)
+						JTBW_AutoCAD.Commons1.ThisEditor.WriteMessage(StringTable.GetString55() & ex.Message)
 					End Try
 				Next datalink
 
@@ -375,7 +375,7 @@ Namespace DrawingReferences
 							End If
 						End If
 					Catch ex As Exception
-						PELREDEX_AutoCAD.Commons1.ThisEditor.WriteMessage(StringTable.GetString56() & ex.Message)
+						JTBW_AutoCAD.Commons1.ThisEditor.WriteMessage(StringTable.GetString56() & ex.Message)
 					End Try
 				Next primer
 
@@ -397,7 +397,7 @@ Namespace DrawingReferences
 
 						RasterImageEntries.Add(Q.HandleText, Q)
 					Catch ex As Exception
-						PELREDEX_AutoCAD.Commons1.ThisEditor.WriteMessage(StringTable.GetString57() & ex.Message)
+						JTBW_AutoCAD.Commons1.ThisEditor.WriteMessage(StringTable.GetString57() & ex.Message)
 					End Try
 				Next im
 
@@ -429,7 +429,7 @@ Namespace DrawingReferences
 						Try
 							UpdateDataLinks()
 						Catch ex As Exception
-							PELREDEX_AutoCAD.Commons1.ThisEditor.WriteMessage(StringTable.GetString58())
+							JTBW_AutoCAD.Commons1.ThisEditor.WriteMessage(StringTable.GetString58())
 						End Try
 					End If
 					' A lock exists only when the drawing is open in the editor. There the changed
@@ -456,7 +456,7 @@ Namespace DrawingReferences
 				Else
 					tr.Dispose()
 				End If
-				AllXPaths.ch = Nothing
+				AllXPaths.AmbientTransaction = Nothing
 			End Using
 			If lck IsNot Nothing Then
 				lck.Dispose()

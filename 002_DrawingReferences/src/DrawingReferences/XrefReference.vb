@@ -1,7 +1,7 @@
 Imports App.Strings
 Imports FENROTOR.FixRefs.Core.FilePathTool
 Imports Autodesk.AutoCAD.DatabaseServices
-Imports PELREDEX_AutoCAD
+Imports JTBW_AutoCAD
 
 Namespace DrawingReferences
 
