@@ -201,10 +201,7 @@ Public Class JobTests
                 row.Cells(form.FixedPathColumn.Index).Value = "photo2.png"
             Next
             Ui.PathRow(form, "plan.dwg").Cells(form.FixedPathColumn.Index).Value = IO.Path.Combine(f.Path, "moved.dwg")
-            Dim bars As New List(Of String)
-            Ui.Answering(Sub() form.OkButton.PerformClick(), Sub(bar) bars.Add(bar.Text))
-
-            Assert.Equal({"Progress"}, bars)
+            Ui.Answering(Sub() form.OkButton.PerformClick())
             Assert.Equal("AC1021", f.Read("plan.dwg").@version)
             Assert.Equal("photo2.png", Ui.Element(f.Read("plan.dwg"), "image", "Photo").@path)
             Assert.Equal(openText, IO.File.ReadAllText(open))

@@ -378,7 +378,7 @@ Friend Class DrawingReferenceForm
                     path.IsOverlayEnabled = False
                     path.IsUnloadMode = False
                     path.IsRemoval = False
-                    path.IsOverlayOnly = False
+                    path.IsOverlayOnly = path.IsOverlay
                 Else
                     path = CType(row.Tag, XrefReference)
                     If path.UsesOriginalPath = False Then
