@@ -45,6 +45,13 @@ Public Class JobTests
                 Assert.Equal(3, output.Split({"Command: "}, StringSplitOptions.None).Length)
             End Using
         End Using
+        Dim replace As String = SettingsAccess.Settings.EditReplace
+        SettingsAccess.Settings.EditReplace = "kept on unload"
+        Call New StartUp_Class_0().Terminate()
+        SettingsAccess.Settings.Reload()
+        Assert.Equal("kept on unload", SettingsAccess.Settings.EditReplace)
+        SettingsAccess.Settings.EditReplace = replace
+        SettingsAccess.Settings.Save()
     End Sub
 
     <Fact>
