@@ -1,7 +1,6 @@
 ' Stand-in for the CAD host: the drawing database (Autodesk.AutoCAD.DatabaseServices), with only the
 ' members that the plug-in calls. A drawing is kept in memory as objects with handles, read from and
 ' saved to the stand-in's own XML drawing format (see DrawingFile.vb and the README).
-Imports System.Reflection
 
 Namespace Autodesk.AutoCAD.DatabaseServices
 

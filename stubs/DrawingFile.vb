@@ -9,7 +9,6 @@
 '     <datalink name="Sheet" connection="book.xlsx!Sheet1" adapter="Excel" targets="1" />
 '   </drawing>
 ' Objects get their handles in the order of the file, so an unchanged file reads with the same handles.
-Imports System.IO
 
 Namespace Autodesk.AutoCAD.DatabaseServices
 

@@ -1,7 +1,6 @@
 ' Stand-in for the CAD host: the host program. It loads the plug-in named on its command line, calls
 ' its IExtensionApplication.Initialize, then runs the command typed at each Command: prompt on
 ' standard input. At end of input it calls Terminate and exits.
-Imports System.Reflection
 Imports Autodesk.AutoCAD.Runtime
 
 Module Host

@@ -1,4 +1,3 @@
-Imports System.Diagnostics
 Imports App.Strings
 Imports Autodesk.AutoCAD.ApplicationServices
 Imports DrawingReferences
@@ -103,7 +102,8 @@ Public Class JobTests
     <Fact>
     Public Sub Job4_PathsTabListsEachReferenceUnderAFilterRowWithNumbersZebraAndLockedCells()
         Using f = PlanFolder()
-            Dim form = Ui.Dialog(IO.Path.Combine(f.Path, "plan.dwg"))
+            Dim dxe As String = f.Save("list.dxe", <dataextraction><folder path="/data"/><file path="/data/a.dwg"/></dataextraction>)
+            Dim form = Ui.Dialog(IO.Path.Combine(f.Path, "plan.dwg"), dxe)
             Dim grid As DataGridView = form.FilePathsGrid
             Dim rows = Ui.PathRows(form)
             Assert.Same(grid.Rows(0), form.FilePathsGrid.Rows.Cast(Of DataGridViewRow).First(Function(r) r.Tag Is Nothing))
@@ -112,10 +112,12 @@ Public Class JobTests
                 StringTable.GetString13() & "|Sheet|book.xlsx!Sheet1|book.xlsx!Sheet1|" & StringTable.GetString163(),
                 StringTable.GetString14() & "|Base|base.dwg|base.dwg|" & StringTable.GetString159(),
                 StringTable.GetString17() & "|Photo|photo.png|photo.png|" & StringTable.GetString163(),
-                StringTable.GetString15() & "|Survey|survey.pdf|survey.pdf|" & StringTable.GetString163()}, texts)
+                StringTable.GetString15() & "|Survey|survey.pdf|survey.pdf|" & StringTable.GetString163(),
+                StringTable.GetString20() & "|data|/data|/data|" & StringTable.GetString163(),
+                StringTable.GetString19() & "|a.dwg|/data/a.dwg|/data/a.dwg|" & StringTable.GetString163()}, texts)
             Assert.Equal(StringTable.GetString172(), Ui.PathRow(form, "Photo").Cells(form.StatusColumn.Index).Value)
             Assert.Equal(StringTable.GetString172() & StringTable.GetString175(), Ui.PathRow(form, "Survey").Cells(form.StatusColumn.Index).Value)
-            Assert.Equal({"1", "2", "3", "4"}, rows.Select(Function(r) CStr(r.HeaderCell.Value)))
+            Assert.Equal({"1", "2", "3", "4", "5", "6"}, rows.Select(Function(r) CStr(r.HeaderCell.Value)))
             Assert.NotEqual(Drawing.Color.Empty, grid.AlternatingRowsDefaultCellStyle.BackColor)
             Dim locked As Drawing.Color = rows(0).Cells(form.ExistingPathColumn.Index).Style.BackColor
             Assert.NotEqual(Drawing.Color.Empty, locked)
