@@ -272,7 +272,7 @@ Namespace App.Strings
             Return "BindGroup"
         End Function
         Friend Shared Function GetString96() As String
-            Return "Bind"
+            Return "Actions"
         End Function
         Friend Shared Function GetString97() As String
             Return "BricsCadDescLabel"
