@@ -27,7 +27,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Private mNextHandle As Long = 1
         Private mFilename As String = ""
         Private mVersion As DwgVersion = DwgVersion.AC1032
-        Private mDisposed As Boolean
 
         Public ReadOnly Property TransactionManager As New TransactionManager()
         Public ReadOnly Property DataLinkManager As New DataLinkManager()
@@ -69,20 +68,14 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
         End Property
 
-        Public ReadOnly Property Filename As String
+        Friend ReadOnly Property Filename As String
             Get
                 Return mFilename
             End Get
         End Property
 
-        Public ReadOnly Property IsDisposed As Boolean
-            Get
-                Return mDisposed
-            End Get
-        End Property
-
+        ''' <summary>The stand-in keeps no file open, so there is nothing to free.</summary>
         Public Sub Dispose() Implements IDisposable.Dispose
-            mDisposed = True
         End Sub
 
         Friend Sub Add(obj As DBObject)
