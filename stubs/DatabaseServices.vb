@@ -270,7 +270,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             If mDisposed Then Throw New InvalidOperationException("The transaction has ended.")
             If id.IsNull Then Throw New ArgumentException("The object id is null.")
             If id.Target.IsErased AndAlso Not openErased Then Throw New InvalidOperationException("The object was erased.")
-            If mode = OpenMode.ForWrite Then Keep(id.Target)
             Return id.Target
         End Function
 

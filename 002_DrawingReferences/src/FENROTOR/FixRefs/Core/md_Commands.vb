@@ -19,13 +19,14 @@ Namespace FENROTOR.FixRefs.Core
         Public Sub FixReferences()
             Dim editor As Editor = JTBW_AutoCAD.Commons1.ThisEditor
             Dim answer As PromptResult = editor.GetString(New PromptStringOptions(vbLf & "Folder of the drawings: ") With {.AllowSpaces = True})
-            If answer.Status <> PromptStatus.OK OrElse answer.StringResult.Trim() = "" Then Return
+            Dim folder As String = answer.StringResult.Trim()
+            If answer.Status <> PromptStatus.OK OrElse folder = "" Then Return
 
             Toolbox.MessageBoxX.mProgBar = New Toolbox.ProgressionBarX(Nothing)
             Autodesk.AutoCAD.ApplicationServices.Application.ShowModelessDialog(Toolbox.MessageBoxX.mProgBar.DisplayForm)
             Dim search As New FileSearchClass()
             Try
-                search.Search(answer.StringResult.Trim(), "*.dwg;*.dxe")
+                search.Search(folder, "*.dwg;*.dxe")
             Finally
                 Toolbox.MessageBoxX.mProgBar.Close()
             End Try
