@@ -147,6 +147,19 @@ Public Class RuleTests
     End Sub
 
     <Fact>
+    Public Sub ApplyFixes_ReloadsAnUnderlayOfAClosedDrawingUnderItsOwnName()
+        Using f As New Folder()
+            f.File("site.dgn")
+            Dim file As String = f.Save("plan.dwg", <drawing version="AC1021"><dgn name="Site" path="site.dgn" loaded="false" references="1"/></drawing>)
+            ReferenceRepairer.GlobalFlag = False
+            Repair(file, Sub(r) r.UnderlayEntries.Values.Single().IsReloadMode = True)
+            Assert.False(ReferenceRepairer.GlobalFlag)
+            Dim dgn = f.Read("plan.dwg").Element("dgn")
+            Assert.Equal({"Site", "true", "1"}, {dgn.@name, dgn.@loaded, dgn.@references})
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ApplyFixes_WritesTheXrefModes()
         Using f As New Folder()
             f.File("d.dwg", "<drawing version=""AC1027"" />")

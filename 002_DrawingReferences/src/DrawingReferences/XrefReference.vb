@@ -377,8 +377,7 @@ Friend Class XrefReference
                         ReferenceObject.Unload()
                         ReferenceObject.Load(Nothing)
                     ElseIf TargetName = StringTable.GetString21() OrElse TargetName.ToUpper = OriginalName.ToUpper Then
-                        TargetName = OriginalName & StringTable.GetString35()
-                        FENROTOR.FixRefs.Core.AllXPaths.RenameTo(TargetName, ReferenceObject)
+                        FENROTOR.FixRefs.Core.AllXPaths.RenameTo(OriginalName & StringTable.GetString35(), ReferenceObject)
                         FENROTOR.FixRefs.Core.AllXPaths.RenameTo(OriginalName, ReferenceObject)
                         HandleText = ReferenceObject.Handle.ToString
                     End If
