@@ -24,6 +24,18 @@ Public Class JobTests
         Return f
     End Function
 
+    ''' <summary>Selects the Photo and Survey rows and replaces the text in them in the Edit dialog.</summary>
+    Private Shared Sub ReplaceInPhotoAndSurvey(form As DrawingReferenceForm, find As String, replacement As String)
+        Ui.SelectRows(form, "Photo", "Survey")
+        Ui.Answering(Sub() form.EditButton.PerformClick(),
+            Sub(edit)
+                Dim dialog = CType(edit, frmEdit)
+                dialog.FindTextBox.Text = find
+                dialog.ReplaceTextBox.Text = replacement
+                dialog.FindAndReplaceButton.PerformClick()
+            End Sub)
+    End Sub
+
     <Fact>
     Public Sub Job1_HostLoadsThePluginFromItsFolderRunsItsCommandAndUnloadsIt()
         Using f As New Folder()
@@ -139,10 +151,19 @@ Public Class JobTests
             Assert.Equal(Drawing.Color.Yellow, fixedPath.Style.BackColor)
             Assert.Equal(StringTable.GetString174(), row.Cells(form.StatusColumn.Index).Value)
 
-            form.FilePathsGrid.ContextMenuStrip.Items(0).PerformClick()
+            Dim undo = form.FilePathsGrid.ContextMenuStrip.Items(0)
+            undo.PerformClick()
             Assert.Equal("photo.png", fixedPath.Value)
             Assert.NotEqual(Drawing.Color.Yellow, fixedPath.Style.BackColor)
             Assert.Equal(StringTable.GetString172(), row.Cells(form.StatusColumn.Index).Value)
+
+            ' Each row that the Edit dialog changes undoes on its own, the last one first.
+            ReplaceInPhotoAndSurvey(form, ".p", ".old.p")
+            Dim survey = Ui.PathRow(form, "Survey").Cells(form.FixedPathColumn.Index)
+            undo.PerformClick()
+            Assert.Equal({"photo.old.png", "survey.pdf"}, {fixedPath.Value, survey.Value})
+            undo.PerformClick()
+            Assert.Equal("photo.png", fixedPath.Value)
             form.Close()
         End Using
     End Sub
@@ -169,14 +190,7 @@ Public Class JobTests
     Public Sub Job7_EditDialogReplacesInTheSelectedRowsRemembersItsFieldsAndRefusesBothFixedOptions()
         Using f = PlanFolder()
             Dim form = Ui.Dialog(IO.Path.Combine(f.Path, "plan.dwg"))
-            Ui.SelectRows(form, "Photo", "Survey")
-            Ui.Answering(Sub() form.EditButton.PerformClick(),
-                Sub(edit)
-                    Dim dialog = CType(edit, frmEdit)
-                    dialog.FindTextBox.Text = "p"
-                    dialog.ReplaceTextBox.Text = "P"
-                    dialog.FindAndReplaceButton.PerformClick()
-                End Sub)
+            ReplaceInPhotoAndSurvey(form, "p", "P")
             Assert.Equal("Photo.Png", Ui.PathRow(form, "Photo").Cells(form.FixedPathColumn.Index).Value)
             Assert.Equal("survey.Pdf", Ui.PathRow(form, "Survey").Cells(form.FixedPathColumn.Index).Value)
 

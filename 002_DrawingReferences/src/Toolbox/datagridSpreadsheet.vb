@@ -156,7 +156,7 @@ Namespace Toolbox
             Dim oldValue As Object = Nothing
             KnownValues.TryGetValue(cell, oldValue)
             KnownValues(cell) = cell.Value
-            If Undoing OrElse Equals(oldValue, cell.Value) Then Return
+            If Undoing OrElse cell.ReadOnly OrElse Equals(oldValue, cell.Value) Then Return
             Dim change As New KeyValuePair(Of DataGridViewCell, Object)(cell, oldValue)
             If GroupDepth > 0 Then
                 CurrentGroup.Add(change)
