@@ -38,6 +38,8 @@ Module Host
                 Catch ex As TargetInvocationException
                     Console.WriteLine(vbLf & "Command failed: " & ex.InnerException.ToString())
                 End Try
+                ' Like the host, handle the window messages that the command left, so closed windows go.
+                Windows.Forms.Application.DoEvents()
             Else
                 Console.WriteLine("Unknown command """ & line & """.")
             End If

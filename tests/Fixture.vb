@@ -60,6 +60,17 @@ Friend Module Ui
         Return messages
     End Function
 
+    Private Declare Function XOpenDisplay Lib "libX11" (name As IntPtr) As IntPtr
+    Private Declare Function XSetInputFocus Lib "libX11" (display As IntPtr, window As IntPtr, revertTo As Integer, time As IntPtr) As Integer
+    Private Declare Function XCloseDisplay Lib "libX11" (display As IntPtr) As Integer
+
+    ''' <summary>Gives the form the X input focus, as a click into it does; it is then the active form.</summary>
+    Public Sub Focus(form As Form)
+        Dim display As IntPtr = XOpenDisplay(IntPtr.Zero)
+        XSetInputFocus(display, form.Handle, 2, IntPtr.Zero)
+        XCloseDisplay(display)
+    End Sub
+
     Public Function Find(Of T As Control)(parent As Control) As IEnumerable(Of T)
         Return parent.Controls.OfType(Of T)().Concat(parent.Controls.Cast(Of Control)().SelectMany(Function(c) Find(Of T)(c)))
     End Function

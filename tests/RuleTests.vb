@@ -252,6 +252,25 @@ Public Class RuleTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub Ok_TakesItsProgressWindowAwayWhileTheDialogIsModal()
+        Using f As New Folder()
+            Dim form As New DrawingReferenceForm()
+            form.LoadDrawings(New List(Of ReferenceRepairer) From {New ReferenceRepairer(f.Save("plan.dwg", <drawing version="AC1021"><image name="Photo" path="photo.png" images="1"/></drawing>))})
+            Dim shown As List(Of String) = Nothing
+            Ui.Answering(Sub() form.ShowDialog(),
+                Sub(dialog)
+                    If dialog IsNot form Then Return
+                    Ui.Focus(form)
+                    Ui.PathRows(form).Single().Cells(form.FixedPathColumn.Index).Value = "p2.png"
+                    form.OkButton.PerformClick()
+                    shown = Application.OpenForms.Cast(Of Form)().Where(Function(o) o.Visible).Select(Function(o) o.Text).ToList()
+                    form.Close()
+                End Sub)
+            Assert.Equal({form.Text}, shown)
+        End Using
+    End Sub
+
     Private Shared Function RunOk(f As Folder, count As Integer, layers As Integer, answer As Action(Of Form)) As List(Of String)
         Dim files = Enumerable.Range(1, count).Select(Function(i) f.Save(i & ".dwg",
             <drawing version="AC1021"><%= Enumerable.Range(1, layers).Select(Function(l) <layer name=<%= "L" & l %>/>) %>

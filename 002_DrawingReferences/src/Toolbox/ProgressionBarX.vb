@@ -27,7 +27,7 @@ Namespace Toolbox
         End Sub
 
         Public Sub Close()
-            DisplayForm.Close()
+            DisplayForm.Dispose()
         End Sub
     End Class
 End Namespace
