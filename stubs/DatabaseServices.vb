@@ -588,6 +588,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Inherits DBObject
 
         Private mSourceFileName As String = ""
+        Private mItemName As String = ""
         Private mLoaded As Boolean
 
         Public Property SourceFileName As String
@@ -597,6 +598,17 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Set(value As String)
                 Changing()
                 mSourceFileName = value
+            End Set
+        End Property
+
+        ''' <summary>The page (PDF), model (DGN) or sheet (DWF) of the file that the underlay shows.</summary>
+        Public Property ItemName As String
+            Get
+                Return mItemName
+            End Get
+            Set(value As String)
+                Changing()
+                mItemName = value
             End Set
         End Property
 

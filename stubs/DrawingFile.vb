@@ -5,7 +5,8 @@
 '     <xref name="Base" path="base.dwg" overlay="false" unloaded="false" nested="false" inserts="1" />
 '     <block name="Door" inserts="2" />
 '     <image name="Photo" path="photo.png" loaded="true" images="1" />
-'     <pdf name="Plan" path="plan.pdf" loaded="true" references="1" />   (also dgn and dwf)
+'     <pdf name="Plan" path="plan.pdf" item="2" loaded="true" references="1" />   (also dgn and dwf; item, the
+'                                            page, model or sheet shown, is left out for the first one)
 '     <datalink name="Sheet" connection="book.xlsx!Sheet1" adapter="Excel" targets="1" />
 '   </drawing>
 ' Objects get their handles in the order of the file, so an unchanged file reads with the same handles.
@@ -168,6 +169,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                     Case "pdf", "dgn", "dwf"
                         Dim def As UnderlayDefinition = CType(Activator.CreateInstance(UnderlayKinds(kind)), UnderlayDefinition)
                         def.SourceFileName = e.@path
+                        def.ItemName = If(e.@item, "")
                         def.SetLoaded(Flag(e, "loaded"))
                         Dim dictionaryKey As String = UnderlayDefinition.GetDictionaryKey(UnderlayKinds(kind))
                         CType(NamedDictionaryId(dictionaryKey, True).Target, DBDictionary).SetAt(e.@name, def)
@@ -220,7 +222,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 For Each entry In Entries(UnderlayDefinition.GetDictionaryKey(kind.Value))
                     Dim def = CType(entry.Value.Target, UnderlayDefinition)
                     root.Add(New XElement(kind.Key, New XAttribute("name", entry.Key), New XAttribute("path", def.SourceFileName),
-                        New XAttribute("loaded", def.Loaded), New XAttribute("references", Live(Of UnderlayReference)().Count(Function(u) u.DefinitionId.Target Is def))))
+                        If(def.ItemName = "", Nothing, New XAttribute("item", def.ItemName)), New XAttribute("loaded", def.Loaded), New XAttribute("references", Live(Of UnderlayReference)().Count(Function(u) u.DefinitionId.Target Is def))))
                 Next
             Next
             For Each entry In Entries(DataLinkDictionaryKey)

@@ -126,7 +126,7 @@ Public Class RuleTests
                 <drawing version="AC1021">
                     <layer name="Base|Walls"/><layer name="Base|Doors"/><layer name="Other|Walls"/>
                     <xref name="Base" path="base.dwg" inserts="1"/>
-                    <image name="Photo" path="photo.png" images="2"/><pdf name="Survey" path="survey.pdf" references="1"/>
+                    <image name="Photo" path="photo.png" images="2"/><pdf name="Survey" path="survey.pdf" item="2" references="1"/>
                 </drawing>)
             ReferenceRepairer.GlobalFlag = False
             Repair(file, Sub(r)
@@ -141,7 +141,7 @@ Public Class RuleTests
             Assert.Equal({"Site|Walls", "Site|Doors", "Other|Walls"}, saved.Elements("layer").Select(Function(e) e.@name))
             Assert.Equal("base.dwg", Ui.Element(saved, "xref", "Site").@path)
             Assert.Equal("2", Ui.Element(saved, "image", "Picture").@images)
-            Assert.Equal("1", Ui.Element(saved, "pdf", "Plan").@references)
+            Assert.Equal("1 2", Ui.Element(saved, "pdf", "Plan").@references & " " & Ui.Element(saved, "pdf", "Plan").@item)
             Assert.Equal(3, saved.Elements().Count(Function(e) e.@path IsNot Nothing))
         End Using
     End Sub

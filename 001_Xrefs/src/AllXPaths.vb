@@ -410,6 +410,7 @@ Public Class AllXPaths
         udic = DirectCast(tr.GetObject(id, OpenMode.ForWrite), DBDictionary)
 
         pc.SourceFileName = underlay.SourceFileName
+        pc.ItemName = underlay.ItemName
         Try
             ' A failed load is ignored, so the rename still goes through when the file cannot be
             ' loaded.

@@ -149,6 +149,7 @@ Friend Class XrefCollector
             ' hidden open of a file another process holds. The other is a read-only document
             ' already open in CAD.
             Me.ErrorMessage = Global.Strings.StringTable.GetString37()
+            If saveDoc Is Nothing Then Working.Dispose()
 
             ' All reference lists stay empty, so TotalReferenceCount is zero and UpdateReferences
             ' returns without reopening the file.
@@ -283,6 +284,7 @@ Friend Class XrefCollector
         ScannedBlocks = AllXPaths.AllXrefs(Working, False)
         ScannedImageDefs = AllXPaths.AllRasterImageDefs(Working)
         ScannedUnderlays = AllXPaths.AllUnderLays(Working)
+        ScannedDataLinks = AllXPaths.AllDataLinks(Working)
 
     End Sub
 
@@ -345,8 +347,8 @@ Friend Class XrefCollector
         Dim trans As Transaction = Working.TransactionManager.StartTransaction()
 
 
-        ' Restored at the end so the host's working database points back to the caller's drawing.
-        ' A failed open returns before the switch.
+        ' Restored when the transaction ends, before Working is disposed, so the host's working
+        ' database points back to the caller's drawing. A failed open returns before the switch.
         Dim savedatabase As Database = HostApplicationServices.WorkingDatabase
 
         HostApplicationServices.WorkingDatabase = Working
@@ -428,8 +430,8 @@ Friend Class XrefCollector
                     prim = RasterRefs(rimage.Handle.ToString)
                     ' The entry is removed and added again under prim.XrefHandle, so the key
                     ' follows any handle the apply step sets.
-                    RasterRefs.Remove(prim.XrefHandle)
                     Dim primitive As RasterImageDef = trans.GetObject(rimage.ObjectId, OpenMode.ForWrite)
+                    RasterRefs.Remove(prim.XrefHandle)
 
                     Dim migrated As Boolean = prim.ApplyToRasterImage(primitive, ri_dict)
                     If migrated Then
@@ -521,6 +523,7 @@ Friend Class XrefCollector
             AllXPaths.AmbientTransaction = Nothing
 
         End Using
+        HostApplicationServices.WorkingDatabase = savedatabase
 
         If lock IsNot Nothing Then
 
@@ -589,9 +592,6 @@ Friend Class XrefCollector
             End If
 
         End If
-
-
-        HostApplicationServices.WorkingDatabase = savedatabase
 
     End Sub
     Private Sub ResetThumbnail()

@@ -312,7 +312,7 @@ Friend Class XrefEntry
 
   ''' <summary>
   ''' Applies the requested edits to an xref block record in a fixed order: remove, overlay flag,
-  ''' load state, path, name, and bind last. The return value is False only when nothing was due
+  ''' path, load state, name, and bind last. The return value is False only when nothing was due
   ''' or the failure happened before any status text was recorded.
   ''' </summary>
   Public Function ApplyToBlockTable(record As BlockTableRecord) As Boolean
@@ -352,6 +352,12 @@ Friend Class XrefEntry
         End If
       End If
 
+      ' The path is set before the reload below, so a reload finds the file at its new path.
+      If record.PathName.ToLower() <> ResolvedPath.ToLower() Then
+        record.PathName = ResolvedPath
+        StatusMessage &= StringTable.GetString17()
+      End If
+
       Dim db As Database = record.Database
       ' A bind needs a loaded, resolved record, so an unloaded or unresolved record gets a
       ' reload first.
@@ -385,20 +391,11 @@ Friend Class XrefEntry
       IsUnloaded = Not record.IsFromOverlayReference
       IsDeferred = record.IsUnloaded
 
-      If record.PathName.ToLower() <> ResolvedPath.ToLower() Then
-        record.PathName = ResolvedPath
-        StatusMessage &= StringTable.GetString17()
-      End If
-
       ' The rename also renames layers whose names contain the old name followed by
-      ' StringTable.GetString19(). The host database is used when the xref database is
-      ' unavailable. Layer errors are swallowed, but the transaction is still committed, so
-      ' renames made before the error stay.
+      ' StringTable.GetString19(): the xref's layers in the host drawing. Layer errors are
+      ' swallowed, but the transaction is still committed, so renames made before the error stay.
       If XrefName <> StringTable.GetString8() AndAlso record.Name <> XrefName Then
-        Dim xrefDb As Database = record.GetXrefDatabase(True)
-        If xrefDb Is Nothing Then
-          xrefDb = record.Database
-        End If
+        Dim xrefDb As Database = record.Database
         Dim oldName As String = record.Name
         record.Name = XrefName
         StatusMessage &= StringTable.GetString18()
@@ -513,8 +510,7 @@ Friend Class XrefEntry
             underlay.Unload()
             underlay.Load(Nothing)
           ElseIf XrefName = StringTable.GetString8() OrElse XrefName.ToUpper() = OriginalName.ToUpper() Then
-            XrefName = OriginalName & StringTable.GetString22()
-            AllXPaths.RenameTo(XrefName, underlay)
+            AllXPaths.RenameTo(OriginalName & StringTable.GetString22(), underlay)
             AllXPaths.RenameTo(OriginalName, underlay)
             XrefHandle = underlay.Handle.ToString()
           End If
@@ -530,8 +526,7 @@ Friend Class XrefEntry
             underlay.Unload()
             underlay.Load(Nothing)
           ElseIf XrefName = StringTable.GetString8() OrElse XrefName.ToUpper() = OriginalName.ToUpper() Then
-            XrefName = OriginalName & StringTable.GetString22()
-            AllXPaths.RenameTo(XrefName, underlay)
+            AllXPaths.RenameTo(OriginalName & StringTable.GetString22(), underlay)
             AllXPaths.RenameTo(OriginalName, underlay)
             XrefHandle = underlay.Handle.ToString()
           End If

@@ -324,7 +324,7 @@ Namespace DrawingReferences
 			Dim tr As Transaction = drawingDatabase.TransactionManager.StartTransaction()
 			Dim originalDatabase As Database = HostApplicationServices.WorkingDatabase
 			' The database is made the working database so that ResolveXrefs and ReloadXrefs act
-			' on it. It is restored at the end of this method.
+			' on it. It is restored when the transaction ends, before the database is disposed.
 			HostApplicationServices.WorkingDatabase = drawingDatabase
 			' References are resolved before they are collected, so that their status reflects the
 			' files as they are now.
@@ -386,8 +386,8 @@ Namespace DrawingReferences
 						Q = RasterImageEntries(imageDef.Handle.ToString)
 						' The entry is taken out and re-added after the update under Q.HandleText,
 						' so its key follows the handle text the entry holds afterwards.
-						RasterImageEntries.Remove(Q.HandleText)
 						Dim i As RasterImageDef = DirectCast(tr.GetObject(imageDef.ObjectId, OpenMode.ForWrite), RasterImageDef)
+						RasterImageEntries.Remove(Q.HandleText)
 						If Q.TryUpdateRasterImage(i, im) Then
 							changed = True
 							If i.IsLoaded Then
@@ -458,6 +458,7 @@ Namespace DrawingReferences
 				End If
 				AllXPaths.AmbientTransaction = Nothing
 			End Using
+			HostApplicationServices.WorkingDatabase = originalDatabase
 			If lck IsNot Nothing Then
 				lck.Dispose()
 				' Regenerates after the lock is released so that the reloaded references are
@@ -500,7 +501,6 @@ Namespace DrawingReferences
 					StatusMessage = StringTable.GetString60()
 				End If
 			End If
-			HostApplicationServices.WorkingDatabase = originalDatabase
 		End Sub
 
 		'''<summary>Actualiza los vínculos de datos desde su origen</summary>
