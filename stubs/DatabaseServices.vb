@@ -479,15 +479,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Next
             Return ids
         End Function
-
-        ''' <summary>
-        ''' The stand-in merges the symbols of a loaded xref (layers named "xref|layer") into the host
-        ''' drawing, so the host database is the one handed back.
-        ''' </summary>
-        Public Function GetXrefDatabase(includeUnresolved As Boolean) As Database
-            If Not IsXref OrElse Not (Resolved OrElse includeUnresolved) Then Return Nothing
-            Return Database
-        End Function
     End Class
 
     ''' <summary>Links an image to its definition; it is owned by the image.</summary>

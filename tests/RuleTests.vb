@@ -164,12 +164,13 @@ Public Class RuleTests
         Using f As New Folder()
             f.File("d.dwg", "<drawing version=""AC1027"" />")
             f.File("e.dwg", "<drawing version=""AC1027"" />")
+            f.File("f.dwg", "<drawing version=""AC1027"" />")
             Dim file As String = f.Save("plan.dwg",
                 <drawing version="AC1021">
                     <layer name="L"/><layer name="D|L"/><layer name="E|L"/><layer name="E|M"/>
                     <xref name="A" path="a.dwg" inserts="1"/><xref name="B" path="b.dwg" inserts="1"/>
                     <xref name="C" path="c.dwg" overlay="true" unloaded="true" inserts="1"/>
-                    <xref name="D" path="d.dwg" inserts="1"/><xref name="E" path="e.dwg" inserts="1"/>
+                    <xref name="D" path="d.dwg" inserts="1"/><xref name="E" path="e.dwg" inserts="1"/><xref name="F" path="lost/f.dwg" inserts="1"/>
                 </drawing>)
             Repair(file, Sub(r)
                              Dim x = r.XrefEntries.Values.ToDictionary(Function(e) e.OriginalName)
@@ -179,10 +180,12 @@ Public Class RuleTests
                              x("C").IsReloadMode = True
                              x("D").IsBindMode = True
                              x("E").IsOverlayEnabled = True
+                             x("F").ResolvedPath = "f.dwg"
+                             x("F").IsBindMode = True
                          End Sub)
             Dim saved = f.Read("plan.dwg")
             Assert.Equal({"A true false", "B false true", "C false false"}, saved.Elements("xref").Select(Function(e) e.@name & " " & e.@overlay & " " & e.@unloaded))
-            Assert.Equal({"D", "E"}, saved.Elements("block").Select(Function(e) e.@name))
+            Assert.Equal({"D", "E", "F"}, saved.Elements("block").Select(Function(e) e.@name))
             Assert.Equal({"L", "D$0$L", "M"}, saved.Elements("layer").Select(Function(e) e.@name))
         End Using
     End Sub

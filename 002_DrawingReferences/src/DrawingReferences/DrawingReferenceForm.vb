@@ -406,8 +406,8 @@ Friend Class DrawingReferenceForm
 
     ''' <summary>
     ''' Shared by both buttons. The Xor converts only paths that are not already in the requested
-    ''' form. Settings-file references are never converted; asking to make them relative shows one
-    ''' warning after the loop.
+    ''' form; an empty fixed path stays empty. Settings-file references are never converted; asking
+    ''' to make them relative shows one warning after the loop.
     ''' </summary>
     Private Sub TransferPath(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToAbsButton.Click, ToRelativeButton.Click
         Dim list As List(Of DataGridViewRow) = datagridSpreadsheet.SelectedRows(Nothing)
@@ -421,8 +421,8 @@ Friend Class DrawingReferenceForm
             Else
                 Dim path As XrefReference = TryCast(row.Tag, XrefReference)
                 If path.Owner.IsSettingsFile = False Then
-                    Dim cellValue As String = row.Cells(FixedPathColumn.Index).Value.ToString
-                    If toRelative Xor FilePathTool.PathIsRelative(cellValue) Then
+                    Dim cellValue As String = If(row.Cells(FixedPathColumn.Index).Value, StringTable.GetString21()).ToString
+                    If cellValue <> StringTable.GetString21() AndAlso (toRelative Xor FilePathTool.PathIsRelative(cellValue)) Then
                         If toRelative Then
                             cellValue = FilePathTool.FixPath2Relative(cellValue, CStr(path.SourceDirectory), path.PathFormat)
                         Else

@@ -172,6 +172,7 @@ Namespace DrawingReferences
 			' failed. An open drawing uses the document's own IsReadOnly flag instead.
 			If (originalDocument Is Nothing AndAlso isFileReadOnly) OrElse (originalDocument IsNot Nothing AndAlso originalDocument.IsReadOnly) Then
 				ErrorMessage = StringTable.GetString50()
+				If originalDocument Is Nothing Then drawingDatabase.Dispose()
 				Exit Sub
 			End If
 			If originalDocument IsNot Nothing Then lck = originalDocument.LockDocument()
@@ -499,6 +500,7 @@ Namespace DrawingReferences
 					End Try
 				Else
 					StatusMessage = StringTable.GetString60()
+					drawingDatabase.Dispose()
 				End If
 			End If
 		End Sub

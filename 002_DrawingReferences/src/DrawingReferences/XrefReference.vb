@@ -231,6 +231,12 @@ Friend Class XrefReference
                     StatusMessage &= StringTable.GetString27()
                 End If
             End If
+            ' The case-insensitive compare avoids rewriting a path that differs only in case. The
+            ' path is set before the reload below, so a reload finds the file at its new path.
+            If ReferenceObject.PathName.ToLower <> ResolvedPath.ToLower Then
+                ReferenceObject.PathName = ResolvedPath
+                StatusMessage &= StringTable.GetString30()
+            End If
             Dim D = ReferenceObject.Database
             ' Binding needs a loaded, resolved xref, so a reload is forced when the xref is
             ' unloaded or unresolved.
@@ -261,17 +267,11 @@ Friend Class XrefReference
             ' against its current state.
             IsOverlay = Not ReferenceObject.IsFromOverlayReference
             IsUnloaded = ReferenceObject.IsUnloaded
-            ' The case-insensitive compare avoids rewriting a path that differs only in case.
-            If ReferenceObject.PathName.ToLower <> ResolvedPath.ToLower Then
-                ReferenceObject.PathName = ResolvedPath
-                StatusMessage &= StringTable.GetString30()
-            End If
-            ' Layers brought in by the xref carry the old name followed by the GetString32 text.
-            ' They are renamed to keep that prefix matching the new name. Layer errors are ignored
-            ' and the transaction is committed regardless.
+            ' Layers brought in by the xref carry the old name followed by the GetString32 text in
+            ' the host drawing. They are renamed to keep that prefix matching the new name. Layer
+            ' errors are ignored and the transaction is committed regardless.
             If TargetName <> StringTable.GetString21() AndAlso ReferenceObject.Name <> TargetName Then
-                Dim db = ReferenceObject.GetXrefDatabase(True)
-                If db Is Nothing Then db = ReferenceObject.Database
+                Dim db = ReferenceObject.Database
                 Dim oldname = ReferenceObject.Name
                 ReferenceObject.Name = TargetName
                 StatusMessage &= StringTable.GetString31()

@@ -85,14 +85,14 @@ Public Class FileSearchClass
         If Not IsNothing(InitalDirectory) Then mInitialDirectory = InitalDirectory
         If IsNothing(mInitialDirectory) Then Throw New ArgumentException(StringTable.GetString6(), StringTable.GetString7())
 
-        If IsNothing(FileMask) OrElse FileMask.Length = 0 Then
+        If IsNothing(FileMask) OrElse FileMask.Trim(";"c).Length = 0 Then
             mFileMask = New Specialized.StringCollection()
             mFileMask.Add(StringTable.GetString8())
         Else
             mFileMask = ParseMasks(FileMask)
         End If
 
-        If IsNothing(DirectoryMask) OrElse DirectoryMask.Length = 0 Then
+        If IsNothing(DirectoryMask) OrElse DirectoryMask.Trim(";"c).Length = 0 Then
             mDirectoryMask = New Specialized.StringCollection()
             mDirectoryMask.Add(StringTable.GetString9())
         Else
