@@ -63,9 +63,9 @@ Public Class RuleTests
             xref.TargetName = "base"
             Assert.True(xref.NeedsFixing())
             xref.TargetName = "Base"
-            xref.IsOverlayOnly = False
+            xref.IsAttachMode = False
             Assert.True(xref.NeedsFixing())
-            xref.IsOverlayOnly = True
+            xref.IsAttachMode = True
             xref.IsUnloadMode = True
             Assert.True(xref.NeedsFixing())
         End Using
@@ -128,15 +128,15 @@ Public Class RuleTests
                     <xref name="Base" path="base.dwg" inserts="1"/>
                     <image name="Photo" path="photo.png" images="2"/><pdf name="Survey" path="survey.pdf" item="2" references="1"/>
                 </drawing>)
-            ReferenceRepairer.GlobalFlag = False
+            ReferenceRepairer.UnderlayRenamed = False
             Repair(file, Sub(r)
                              r.XrefEntries.Values.Single().TargetName = "Site"
                              r.RasterImageEntries.Values.Single().TargetName = "Picture"
                          End Sub)
-            Assert.False(ReferenceRepairer.GlobalFlag)
+            Assert.False(ReferenceRepairer.UnderlayRenamed)
             Repair(file, Sub(r) r.UnderlayEntries.Values.Single().TargetName = "Plan")
-            Assert.True(ReferenceRepairer.GlobalFlag)
-            ReferenceRepairer.GlobalFlag = False
+            Assert.True(ReferenceRepairer.UnderlayRenamed)
+            ReferenceRepairer.UnderlayRenamed = False
             Dim saved = f.Read("plan.dwg")
             Assert.Equal({"Site|Walls", "Site|Doors", "Other|Walls"}, saved.Elements("layer").Select(Function(e) e.@name))
             Assert.Equal("base.dwg", Ui.Element(saved, "xref", "Site").@path)
@@ -151,9 +151,9 @@ Public Class RuleTests
         Using f As New Folder()
             f.File("site.dgn")
             Dim file As String = f.Save("plan.dwg", <drawing version="AC1021"><dgn name="Site" path="site.dgn" loaded="false" references="1"/></drawing>)
-            ReferenceRepairer.GlobalFlag = False
+            ReferenceRepairer.UnderlayRenamed = False
             Repair(file, Sub(r) r.UnderlayEntries.Values.Single().IsReloadMode = True)
-            Assert.False(ReferenceRepairer.GlobalFlag)
+            Assert.False(ReferenceRepairer.UnderlayRenamed)
             Dim dgn = f.Read("plan.dwg").Element("dgn")
             Assert.Equal({"Site", "true", "1"}, {dgn.@name, dgn.@loaded, dgn.@references})
         End Using
@@ -174,12 +174,12 @@ Public Class RuleTests
                 </drawing>)
             Repair(file, Sub(r)
                              Dim x = r.XrefEntries.Values.ToDictionary(Function(e) e.OriginalName)
-                             x("A").IsOverlayOnly = False
+                             x("A").IsAttachMode = False
                              x("B").IsUnloadMode = True
-                             x("C").IsOverlayOnly = True
+                             x("C").IsAttachMode = True
                              x("C").IsReloadMode = True
                              x("D").IsBindMode = True
-                             x("E").IsOverlayEnabled = True
+                             x("E").IsBindInsertMode = True
                              x("F").ResolvedPath = "f.dwg"
                              x("F").IsBindMode = True
                          End Sub)

@@ -15,13 +15,13 @@ Public Class XrefsPartTests
             Dim kinds = {collector.XrefRefs, collector.RasterRefs, collector.UnderlayRefs, collector.DataLinkRefs}
             Assert.Equal({"lost/base.dwg Base", "photo.png Photo", "survey.pdf Survey", "book.xlsx Sheet"}, kinds.Select(Function(d) d.Values.Single().ResolvedPath & " " & d.Values.Single().XrefName))
             collector.XrefRefs.Values.Single().ResolvedPath = "base.dwg"
-            collector.XrefRefs.Values.Single().IsAttachRequested = True
+            collector.XrefRefs.Values.Single().IsBindRequested = True
             collector.RasterRefs.Values.Single().ResolvedPath = "p2.png"
             collector.UnderlayRefs.Values.Single().XrefName = "Plan"
             collector.DataLinkRefs.Values.Single().ResolvedPath = "book2.xlsx"
             collector.UpdateReferences()
             Assert.Equal(Global.Strings.StringTable.GetString48(), collector.ResultMessage)
-            Assert.True(XrefCollector.LoggingEnabled)
+            Assert.True(XrefCollector.UnderlayRenamed)
             Dim saved = f.Read("plan.dwg")
             Assert.Equal("AC1021", saved.@version)
             Assert.Equal("p2.png", Ui.Element(saved, "image", "Photo").@path)

@@ -12,16 +12,16 @@ Imports Teigha.GraphicsInterface
 Imports FPT = FENROTOR.FixRefs.Core.FilePathTool.RelativePathFormat
 Friend Class XrefCollector
     ''' <summary>
-    ''' Shared, so the setting applies to every collector.
+    ''' Set when an underlay is renamed. Shared, so it covers every collector.
     ''' </summary>
-    Private Shared mLoggingEnabled As Boolean
+    Private Shared mUnderlayRenamed As Boolean
 
-    Friend Shared Property LoggingEnabled As Boolean
+    Friend Shared Property UnderlayRenamed As Boolean
         Get
-            Return mLoggingEnabled
+            Return mUnderlayRenamed
         End Get
         Set(value As Boolean)
-            mLoggingEnabled = value
+            mUnderlayRenamed = value
         End Set
     End Property
 
@@ -407,9 +407,9 @@ Friend Class XrefCollector
                         migrated2018 = True
 
 
-                        ' Only xrefs that stay attached and loaded, with no attach, overlay,
+                        ' Only xrefs that stay attached and loaded, with no bind, bind-insert,
                         ' unload or remove request, are reloaded.
-                        If Not (prim.IsAttachRequested Or prim.IsOverlayRequested) AndAlso Not prim.IsUnloadRequested AndAlso Not prim.IsRemoveRequested AndAlso Not Primarybr2.IsUnloaded Then
+                        If Not (prim.IsBindRequested Or prim.IsBindInsertRequested) AndAlso Not prim.IsUnloadRequested AndAlso Not prim.IsRemoveRequested AndAlso Not Primarybr2.IsUnloaded Then
                             rblocks.Add(Primarybr2.ObjectId)
                         End If
                     End If

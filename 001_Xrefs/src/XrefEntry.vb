@@ -22,19 +22,19 @@ Friend Class XrefEntry
   Public IsPathLocked As Boolean
   Public PathFormat As FilePathTool.RelativePathFormat
   Public OriginalName As String
-  Public IsOverlay As Boolean
+  Public IsNameLocked As Boolean
   Public UseRawPath As Boolean
 
+  Private m_isUnused As Boolean
   Private m_isAttached As Boolean
   Private m_isUnloaded As Boolean
-  Private m_isDeferred As Boolean
   Private m_linkKind As XrefState
   Private m_isRemoveRequested As Boolean
   Private m_isUnloadRequested As Boolean
   Private m_isReloadRequested As Boolean
+  Private m_isBindRequested As Boolean
+  Private m_isBindInsertRequested As Boolean
   Private m_isAttachRequested As Boolean
-  Private m_isOverlayRequested As Boolean
-  Private m_isNestedOverlay As Boolean
 
   Friend CurrentTransaction As Transaction
 
@@ -42,10 +42,19 @@ Friend Class XrefEntry
 
 #Region "Properties"
 
-  Public ReadOnly Property IsAttached As Boolean
+  Public ReadOnly Property IsUnused As Boolean
+    Get
+      Return m_isUnused
+    End Get
+  End Property
+
+  Public Property IsAttached As Boolean
     Get
       Return m_isAttached
     End Get
+    Set(h As Boolean)
+      m_isAttached = h
+    End Set
   End Property
 
   Public Property IsUnloaded As Boolean
@@ -54,15 +63,6 @@ Friend Class XrefEntry
     End Get
     Set(h As Boolean)
       m_isUnloaded = h
-    End Set
-  End Property
-
-  Public Property IsDeferred As Boolean
-    Get
-      Return m_isDeferred
-    End Get
-    Set(h As Boolean)
-      m_isDeferred = h
     End Set
   End Property
 
@@ -99,30 +99,30 @@ Friend Class XrefEntry
     End Set
   End Property
 
+  Public Property IsBindRequested As Boolean
+    Get
+      Return m_isBindRequested
+    End Get
+    Set(h As Boolean)
+      m_isBindRequested = h
+    End Set
+  End Property
+
+  Public Property IsBindInsertRequested As Boolean
+    Get
+      Return m_isBindInsertRequested
+    End Get
+    Set(h As Boolean)
+      m_isBindInsertRequested = h
+    End Set
+  End Property
+
   Public Property IsAttachRequested As Boolean
     Get
       Return m_isAttachRequested
     End Get
     Set(h As Boolean)
       m_isAttachRequested = h
-    End Set
-  End Property
-
-  Public Property IsOverlayRequested As Boolean
-    Get
-      Return m_isOverlayRequested
-    End Get
-    Set(h As Boolean)
-      m_isOverlayRequested = h
-    End Set
-  End Property
-
-  Public Property IsNestedOverlay As Boolean
-    Get
-      Return m_isNestedOverlay
-    End Get
-    Set(h As Boolean)
-      m_isNestedOverlay = h
     End Set
   End Property
 
@@ -173,7 +173,7 @@ Friend Class XrefEntry
   ''' <summary>
   ''' Returns Nothing for several kinds, so callers must handle a missing value.
   ''' </summary>
-  Public Function GetExtraText() As String
+  Public Function FileExtension() As String
     Select Case LinkKind
       Case XrefState.Detached
         Return Nothing
@@ -204,19 +204,19 @@ Friend Class XrefEntry
   ''' re-appended after conversion, so only the path part is converted. Example: a marker at index
   ''' 12 means characters 0–11 are converted and the rest is kept verbatim.
   ''' </summary>
-  Public Sub New(sourceFile As String, name As String, overlay As Boolean, attached As Boolean, handle As String, state As XrefState, collector As XrefCollector, Optional format As FilePathTool.RelativePathFormat = FilePathTool.RelativePathFormat.Dot, Optional rawPath As Boolean = False, Optional unloaded As Boolean = False, Optional deferred As Boolean = False)
+  Public Sub New(sourceFile As String, name As String, nameLocked As Boolean, unused As Boolean, handle As String, state As XrefState, collector As XrefCollector, Optional format As FilePathTool.RelativePathFormat = FilePathTool.RelativePathFormat.Dot, Optional rawPath As Boolean = False, Optional attached As Boolean = False, Optional unloaded As Boolean = False)
     PathFormat = format
     Owner = collector
     XrefHandle = handle
     SourcePath = sourceFile
     OriginalName = name
-    IsOverlay = overlay
-    m_isAttached = attached
+    IsNameLocked = nameLocked
+    m_isUnused = unused
     XrefName = name
     UseRawPath = rawPath
+    IsAttached = attached
+    IsAttachRequested = IsAttached
     IsUnloaded = unloaded
-    IsNestedOverlay = IsUnloaded
-    IsDeferred = deferred
     m_linkKind = state
     If UseRawPath Then
       ResolvedPath = SourcePath
@@ -250,19 +250,19 @@ Friend Class XrefEntry
     If IsRemoveRequested Then
       Return True
     End If
-    ' Unload, reload, attach and overlay requests only count for kinds that can be loaded.
+    ' Unload, reload, bind and attach-type requests only count for kinds that can be loaded.
     ' Detached, Missing, Unresolved and Unspecified entries change only through a path edit, a
     ' rename or removal.
     If LinkKind <> XrefState.Detached AndAlso LinkKind <> XrefState.Missing AndAlso LinkKind <> XrefState.Unresolved AndAlso LinkKind <> XrefState.Unspecified Then
       If LinkKind = XrefState.Attached Then
-        If IsAttachRequested Then Return True
-        If IsOverlayRequested Then Return True
-        If IsUnloaded <> IsNestedOverlay Then Return True
+        If IsBindRequested Then Return True
+        If IsBindInsertRequested Then Return True
+        If IsAttached <> IsAttachRequested Then Return True
         If IsReloadRequested Then Return True
-        If Not IsDeferred AndAlso IsUnloadRequested Then Return True
+        If Not IsUnloaded AndAlso IsUnloadRequested Then Return True
       Else
         If IsReloadRequested Then Return True
-        If Not IsDeferred AndAlso IsUnloadRequested Then Return True
+        If Not IsUnloaded AndAlso IsUnloadRequested Then Return True
       End If
     End If
     If ResolvedPath = StringTable.GetString8() Then
@@ -340,12 +340,12 @@ Friend Class XrefEntry
       StatusMessage = StringTable.GetString8()
       ' The record is read again after the attempt, so the message reports the flag's real state
       ' even if the attempt threw.
-      If record.IsFromOverlayReference <> (Not IsNestedOverlay) Then
+      If record.IsFromOverlayReference <> (Not IsAttachRequested) Then
         Try
-          SetOverlayFlag(record, Not IsNestedOverlay)
+          SetOverlayFlag(record, Not IsAttachRequested)
         Catch ex As Exception
         End Try
-        If record.IsFromOverlayReference = (Not IsNestedOverlay) Then
+        If record.IsFromOverlayReference = (Not IsAttachRequested) Then
           StatusMessage &= StringTable.GetString13()
         Else
           StatusMessage &= StringTable.GetString14()
@@ -361,19 +361,19 @@ Friend Class XrefEntry
       Dim db As Database = record.Database
       ' A bind needs a loaded, resolved record, so an unloaded or unresolved record gets a
       ' reload first.
-      If (IsAttachRequested Or IsOverlayRequested) AndAlso (record.IsUnloaded Or Not record.IsResolved) Then
+      If (IsBindRequested Or IsBindInsertRequested) AndAlso (record.IsUnloaded Or Not record.IsResolved) Then
         IsReloadRequested = True
       End If
 
-      ' An unload request wins over a reload. A reload without a following bind just sets
-      ' IsUnloaded back to False. With a bind, ReloadXrefs runs, and any error it raises is
-      ' ignored.
+      ' An unload request wins over a reload. A reload without a following bind just sets the
+      ' record's IsUnloaded back to False. With a bind, ReloadXrefs runs, and any error it raises
+      ' is ignored.
       If IsUnloadRequested Then
         record.IsUnloaded = True
         StatusMessage &= StringTable.GetString15()
       ElseIf IsReloadRequested Then
         record.IsUnloaded = True
-        If IsAttachRequested Or IsOverlayRequested Then
+        If IsBindRequested Or IsBindInsertRequested Then
           Try
             Dim reloadIds As New ObjectIdCollection()
             reloadIds.Add(record.Id)
@@ -388,8 +388,8 @@ Friend Class XrefEntry
 
       ' The entry's flags are refreshed from the record after the changes, so the next
       ' NeedsUpdate compares against the record's current state.
-      IsUnloaded = Not record.IsFromOverlayReference
-      IsDeferred = record.IsUnloaded
+      IsAttached = Not record.IsFromOverlayReference
+      IsUnloaded = record.IsUnloaded
 
       ' The rename also renames layers whose names contain the old name followed by
       ' StringTable.GetString19(): the xref's layers in the host drawing. Layer errors are
@@ -417,13 +417,13 @@ Friend Class XrefEntry
         End If
       End If
 
-      ' BindXrefs is passed IsOverlayRequested as its insert flag. It runs after the path and
+      ' BindXrefs is passed IsBindInsertRequested as its insert flag. It runs after the path and
       ' name changes.
-      If IsAttachRequested Or IsOverlayRequested Then
+      If IsBindRequested Or IsBindInsertRequested Then
         Dim bindIds As New ObjectIdCollection()
         bindIds.Add(record.Id)
-        db.BindXrefs(bindIds, IsOverlayRequested)
-        If IsAttachRequested Then
+        db.BindXrefs(bindIds, IsBindInsertRequested)
+        If IsBindRequested Then
           StatusMessage &= StringTable.GetString20()
         Else
           StatusMessage &= StringTable.GetString21()
@@ -461,7 +461,7 @@ Friend Class XrefEntry
           imageDef.Load()
           imageDef.OpenImage()
         End If
-        IsDeferred = Not imageDef.IsLoaded
+        IsUnloaded = Not imageDef.IsLoaded
         Try
           imageDef.SourceFileName = ResolvedPath
         Catch ex As Exception
@@ -471,7 +471,7 @@ Friend Class XrefEntry
           AllXPaths.RenameTo(XrefName, imageDef)
           XrefHandle = imageDef.Handle.ToString()
         End If
-        If Not imageDef.IsLoaded AndAlso Not IsDeferred Then
+        If Not imageDef.IsLoaded AndAlso Not IsUnloaded Then
           Try
             imageDef.Load()
             imageDef.OpenImage()
@@ -515,7 +515,7 @@ Friend Class XrefEntry
             XrefHandle = underlay.Handle.ToString()
           End If
         End If
-        IsDeferred = Not underlay.Loaded
+        IsUnloaded = Not underlay.Loaded
         Try
           underlay.SourceFileName = ResolvedPath
         Catch ex As Exception
@@ -534,7 +534,7 @@ Friend Class XrefEntry
         If XrefName <> StringTable.GetString8() AndAlso XrefName.ToUpper() <> OriginalName.ToUpper() Then
           AllXPaths.RenameTo(XrefName, underlay)
           XrefHandle = underlay.Handle.ToString()
-          XrefCollector.LoggingEnabled = True
+          XrefCollector.UnderlayRenamed = True
         End If
         If StatusMessage = StringTable.GetString8() Then
           StatusMessage = StringTable.GetString12()

@@ -252,7 +252,7 @@ Friend Class DrawingReferenceForm
 
         Me.SetRowStatus(pathRow, FilePath)
 
-        If FilePath.IsAttached = True Then
+        If FilePath.IsNameLocked = True Then
             pathRow.Cells(FixedNameColumn.Index).ReadOnly = True
         End If
         If FilePath.UsesOriginalPath = True Then
@@ -263,12 +263,12 @@ Friend Class DrawingReferenceForm
         Return pathRow
     End Function
     ''' <summary>
-    ''' For the Attach action, the text depends on IsOverlay, with a suffix when unloaded. For any
+    ''' For the Attach action, the text depends on IsAttached, with a suffix when unloaded. For any
     ''' other action, it depends on IsUnloaded alone.
     ''' </summary>
     Private Sub SetRowStatus(ByVal path_row As DataGridViewRow, ByVal file As XrefReference)
         If file.Action = XrefReference.ReferenceAction.Attach Then
-            path_row.Cells.Item(AttachColumn.Index).Value = IIf(file.IsOverlay, StringTable.GetString159(), StringTable.GetString160())
+            path_row.Cells.Item(AttachColumn.Index).Value = IIf(file.IsAttached, StringTable.GetString159(), StringTable.GetString160())
             If file.IsUnloaded Then
                 path_row.Cells.Item(AttachColumn.Index).Value += StringTable.GetString161()
             End If
@@ -301,7 +301,7 @@ Friend Class DrawingReferenceForm
         Me.RowUnSetEmpty()
         ' Cleared before the loop and checked after the reload, so the final message reflects this
         ' run only.
-        ReferenceRepairer.GlobalFlag = False
+        ReferenceRepairer.UnderlayRenamed = False
 
         For Each drawing As ReferenceRepairer In Releases
             count += 1
@@ -346,7 +346,7 @@ Friend Class DrawingReferenceForm
 
         LoadDrawings(Releases, True)
 
-        If ReferenceRepairer.GlobalFlag Then
+        If ReferenceRepairer.UnderlayRenamed Then
 
             Toolbox.MessageBoxX.Show(StringTable.GetString169(), False, False, False)
         End If
@@ -375,10 +375,10 @@ Friend Class DrawingReferenceForm
                     path.ResolvedPath = path.OriginalPath
                     path.IsBindMode = False
                     path.IsReloadMode = False
-                    path.IsOverlayEnabled = False
+                    path.IsBindInsertMode = False
                     path.IsUnloadMode = False
                     path.IsRemoval = False
-                    path.IsOverlayOnly = path.IsOverlay
+                    path.IsAttachMode = path.IsAttached
                 Else
                     path = CType(row.Tag, XrefReference)
                     If path.UsesOriginalPath = False Then
@@ -390,7 +390,7 @@ Friend Class DrawingReferenceForm
                             path.ResolvedPath = iFullPath
                         End If
                     End If
-                    If path.IsAttached = False Then
+                    If path.IsNameLocked = False Then
                         Dim iFileName As String = Nothing
                         If Not row.Cells.Item(FixedNameColumn.Index).Value Is Nothing Then
                             iFileName = row.Cells.Item(FixedNameColumn.Index).Value.ToString
@@ -504,7 +504,7 @@ Friend Class DrawingReferenceForm
             End If
 
             Dim eText As String = StringTable.GetString21()
-            If path.IsPersistent Then
+            If path.IsUnused Then
                 eText = StringTable.GetString171()
             End If
             ' Any pending action clears SimpleCorrect through the ByRef argument.
@@ -554,12 +554,12 @@ Friend Class DrawingReferenceForm
         Me.SetRowStatus(row, path)
 
         If path.Action = XrefReference.ReferenceAction.Attach Then
-            ' A difference between IsOverlayOnly and IsOverlay means the attach type is to be
+            ' A difference between IsAttachMode and IsAttached means the attach type is to be
             ' switched.
-            If path.IsOverlay <> path.IsOverlayOnly Then
+            If path.IsAttached <> path.IsAttachMode Then
                 SimpleCorrect = False
                 Dim rText As String
-                If path.IsOverlayOnly Then
+                If path.IsAttachMode Then
                     rText = StringTable.GetString178()
                 Else
                     rText = StringTable.GetString179()
@@ -571,7 +571,7 @@ Friend Class DrawingReferenceForm
             If path.IsBindMode Then
                 SimpleCorrect = False
                 row.Cells.Item(AttachColumn.Index).Value = row.Cells.Item(AttachColumn.Index).Value.ToString + StringTable.GetString180()
-            ElseIf path.IsOverlayEnabled Then
+            ElseIf path.IsBindInsertMode Then
                 SimpleCorrect = False
                 row.Cells.Item(AttachColumn.Index).Value = row.Cells.Item(AttachColumn.Index).Value.ToString + StringTable.GetString181()
             End If
@@ -694,18 +694,18 @@ Friend Class DrawingReferenceForm
     End Sub
     ''' <summary>
     ''' The button that closed the dialog decides the change. Bind, bind-insert, unload and reload
-    ''' each clear the conflicting flags. Clear and the bind actions set IsOverlayOnly back to
-    ''' IsOverlay.
+    ''' each clear the conflicting flags. Clear and the bind actions set IsAttachMode back to
+    ''' IsAttached.
     ''' </summary>
     Private Sub EditPath(ByVal row As DataGridViewRow, ByVal edit As FENROTOR.FixRefs.Core.frmEdit)
         Dim path As XrefReference = TryCast(row.Tag, XrefReference)
         If edit.clicked Is edit.ClearButton Then
             path.IsRemoval = False
             path.IsBindMode = False
-            path.IsOverlayEnabled = False
+            path.IsBindInsertMode = False
             path.IsReloadMode = False
             path.IsUnloadMode = False
-            path.IsOverlayOnly = path.IsOverlay
+            path.IsAttachMode = path.IsAttached
 
         ElseIf edit.clicked Is edit.FindAndReplaceButton Then
             Dim textToReplace As String = edit.FindTextBox.Text
@@ -718,11 +718,11 @@ Friend Class DrawingReferenceForm
             End If
 
         ElseIf edit.clicked Is edit.ChangeToAttachedButton Then
-            path.IsOverlayOnly = True
+            path.IsAttachMode = True
             path.IsRemoval = False
 
         ElseIf edit.clicked Is edit.ChangeToOverlayButton Then
-            path.IsOverlayOnly = False
+            path.IsAttachMode = False
             path.IsRemoval = False
 
         ElseIf edit.clicked Is edit.DetachButton Then
@@ -730,30 +730,30 @@ Friend Class DrawingReferenceForm
 
         ElseIf edit.clicked Is edit.BindButton Then
             path.IsBindMode = True
-            path.IsOverlayEnabled = False
+            path.IsBindInsertMode = False
             path.IsRemoval = False
             path.IsUnloadMode = False
             path.IsReloadMode = False
-            path.IsOverlayOnly = path.IsOverlay
+            path.IsAttachMode = path.IsAttached
 
         ElseIf edit.clicked Is edit.BindInsertButton Then
-            path.IsOverlayEnabled = True
+            path.IsBindInsertMode = True
             path.IsBindMode = False
             path.IsRemoval = False
             path.IsUnloadMode = False
             path.IsReloadMode = False
-            path.IsOverlayOnly = path.IsOverlay
+            path.IsAttachMode = path.IsAttached
 
         ElseIf edit.clicked Is edit.UnloadButton Then
             path.IsUnloadMode = True
             path.IsReloadMode = False
-            path.IsOverlayEnabled = False
+            path.IsBindInsertMode = False
             path.IsBindMode = False
             path.IsRemoval = False
         ElseIf edit.clicked Is edit.ReloadButton Then
             path.IsUnloadMode = False
             path.IsReloadMode = True
-            path.IsOverlayEnabled = False
+            path.IsBindInsertMode = False
             path.IsBindMode = False
             path.IsRemoval = False
         Else
@@ -808,7 +808,7 @@ Friend Class DrawingReferenceForm
             End If
 
             ' If the current target is a directory, the name stays blank. Otherwise the text from
-            ' the last GetString193 value onward is removed when DescribeStatus is Nothing or
+            ' the last GetString193 value onward is removed when FileExtension is Nothing or
             ' matches it ignoring case. A separator at index 0, or none at all, keeps the name
             ' whole.
             If FileIO.FileSystem.DirectoryExists(currentPath) Then
@@ -818,7 +818,7 @@ Friend Class DrawingReferenceForm
             Else
                 exPath = System.IO.Path.GetDirectoryName(currentPath)
                 TargetName = System.IO.Path.GetFileName(currentPath)
-                targetExt = path.DescribeStatus
+                targetExt = path.FileExtension
 
                 Dim i As Integer = TargetName.LastIndexOf(StringTable.GetString193())
 

@@ -11,7 +11,7 @@ Namespace DrawingReferences
 	''' Recolecta la información de un archivo DWG
 	''' </summary>
 	Friend Class ReferenceRepairer
-		Friend Shared Property GlobalFlag As Boolean
+		Friend Shared Property UnderlayRenamed As Boolean
 
 		''' <summary>
 		''' Path completo del archivo
@@ -364,10 +364,10 @@ Namespace DrawingReferences
 						Dim layout As BlockTableRecord = DirectCast(tr.GetObject(primer.ObjectId, OpenMode.ForWrite), BlockTableRecord)
 						If Q.TryUpdateBlockReference(layout) Then
 							changed = True
-							' Bound and overlay-enabled xrefs are never queued for reload.
+							' Xrefs bound or bound as inserts are never queued for reload.
 							' Unload-mode xrefs are always queued. Others are queued only when
 							' they are not being removed and are currently loaded.
-							If Not (Q.IsBindMode Or Q.IsOverlayEnabled) Then
+							If Not (Q.IsBindMode Or Q.IsBindInsertMode) Then
 								If Q.IsUnloadMode Then
 									AddedXrefs.Add(primer.ObjectId)
 								ElseIf Not Q.IsRemoval AndAlso Not primer.IsUnloaded Then

@@ -20,19 +20,19 @@ Friend Class XrefReference
     Public IsSelected As Boolean
     Public PathFormat As FENROTOR.FixRefs.Core.FilePathTool.RelativePathFormat
     Public OriginalName As String
-    Public IsAttached As Boolean
+    Public IsNameLocked As Boolean
     Public UsesOriginalPath As Boolean
 
-    ReadOnly Property IsPersistent As Boolean
-    Property IsOverlay As Boolean
+    ReadOnly Property IsUnused As Boolean
+    Property IsAttached As Boolean
     Property IsUnloaded As Boolean
     ReadOnly Property Action As ReferenceAction
     Property IsRemoval As Boolean
     Property IsUnloadMode As Boolean
     Property IsReloadMode As Boolean
     Property IsBindMode As Boolean
-    Property IsOverlayEnabled As Boolean
-    Property IsOverlayOnly As Boolean
+    Property IsBindInsertMode As Boolean
+    Property IsAttachMode As Boolean
 
     Friend ActiveTransaction As Transaction
 
@@ -74,7 +74,7 @@ Friend Class XrefReference
     ''' Keep, Detach, Ignore and unknown actions return Nothing. Attach and Overlay share the same
     ''' text.
     ''' </summary>
-    Public Function DescribeStatus() As String
+    Public Function FileExtension() As String
         Select Case Action
             Case ReferenceAction.Keep : Return Nothing
             Case ReferenceAction.Attach : Return StringTable.GetString22()
@@ -97,24 +97,24 @@ Friend Class XrefReference
     ''' <summary>
     ''' ResolvedPath is built from the path up to the StringTable.GetString23 text. That part is
     ''' made absolute against the drawing's folder. If it was relative, it is turned back into a
-    ''' relative path in PathFormat. The remainder is appended unchanged. With NewPathRelative the
-    ''' original path is kept as is.
+    ''' relative path in PathFormat. The remainder is appended unchanged. With RawPath the original
+    ''' path is kept as is.
     ''' </summary>
-    Public Sub New(ByVal Path As String, ByVal Name As String, ByVal Fix_this As Boolean, ByVal DeleteRef As Boolean, ByVal ReferenceID As String, ByVal Reference_Type As ReferenceAction, ByVal ReferenceObject As ReferenceRepairer, Optional ByVal RelativePathFormat As FENROTOR.FixRefs.Core.FilePathTool.RelativePathFormat = FENROTOR.FixRefs.Core.FilePathTool.RelativePathFormat.Dot, Optional ByVal NewPathRelative As Boolean = False, Optional ByVal Let_Default As Boolean = False, Optional ByVal Set_Unload_When_Fix_Flag As Boolean = False)
+    Public Sub New(ByVal Path As String, ByVal Name As String, ByVal NameLocked As Boolean, ByVal Unused As Boolean, ByVal ReferenceID As String, ByVal Reference_Type As ReferenceAction, ByVal Repairer As ReferenceRepairer, Optional ByVal RelativePathFormat As FENROTOR.FixRefs.Core.FilePathTool.RelativePathFormat = FENROTOR.FixRefs.Core.FilePathTool.RelativePathFormat.Dot, Optional ByVal RawPath As Boolean = False, Optional ByVal Attached As Boolean = False, Optional ByVal Unloaded As Boolean = False)
         Me.PathFormat = RelativePathFormat
-        Me.Owner = ReferenceObject
+        Me.Owner = Repairer
         Me.HandleText = ReferenceID
         OriginalPath = Path
         OriginalName = Name
-        IsAttached = Fix_this
-        IsPersistent = DeleteRef
+        IsNameLocked = NameLocked
+        IsUnused = Unused
         TargetName = Name
-        UsesOriginalPath = NewPathRelative
-        IsOverlay = Let_Default
-        ' IsOverlayOnly starts equal to IsOverlay, so NeedsFixing sees an overlay change only
+        UsesOriginalPath = RawPath
+        IsAttached = Attached
+        ' IsAttachMode starts equal to IsAttached, so NeedsFixing sees an overlay change only
         ' after one of them is altered.
-        IsOverlayOnly = IsOverlay
-        IsUnloaded = Set_Unload_When_Fix_Flag
+        IsAttachMode = IsAttached
+        IsUnloaded = Unloaded
         Action = Reference_Type
         If UsesOriginalPath Then
             ResolvedPath = OriginalPath
@@ -155,8 +155,8 @@ Friend Class XrefReference
             Case ReferenceAction.Keep, ReferenceAction.Overlay, ReferenceAction.Ignore, ReferenceAction.None
             Case ReferenceAction.Attach
                 If IsBindMode Then Return True
-                If IsOverlayEnabled Then Return True
-                If IsOverlay <> IsOverlayOnly Then Return True
+                If IsBindInsertMode Then Return True
+                If IsAttached <> IsAttachMode Then Return True
                 If IsReloadMode Then Return True
                 If Not IsUnloaded AndAlso IsUnloadMode Then Return True
             Case Else
@@ -220,12 +220,12 @@ Friend Class XrefReference
             StatusMessage = StringTable.GetString21()
             ' Setting the flag may throw, so success is judged by reading the flag back, not by
             ' the exception.
-            If ReferenceObject.IsFromOverlayReference <> (Not IsOverlayOnly) Then
+            If ReferenceObject.IsFromOverlayReference <> (Not IsAttachMode) Then
                 Try
-                    SetIsFromOverlayReference(ReferenceObject, Not IsOverlayOnly)
+                    SetIsFromOverlayReference(ReferenceObject, Not IsAttachMode)
                 Catch
                 End Try
-                If ReferenceObject.IsFromOverlayReference = (Not IsOverlayOnly) Then
+                If ReferenceObject.IsFromOverlayReference = (Not IsAttachMode) Then
                     StatusMessage &= StringTable.GetString26()
                 Else
                     StatusMessage &= StringTable.GetString27()
@@ -240,7 +240,7 @@ Friend Class XrefReference
             Dim D = ReferenceObject.Database
             ' Binding needs a loaded, resolved xref, so a reload is forced when the xref is
             ' unloaded or unresolved.
-            If (IsBindMode Or IsOverlayEnabled) AndAlso (ReferenceObject.IsUnloaded Or Not ReferenceObject.IsResolved) Then
+            If (IsBindMode Or IsBindInsertMode) AndAlso (ReferenceObject.IsUnloaded Or Not ReferenceObject.IsResolved) Then
                 IsReloadMode = True
             End If
             If IsUnloadMode Then
@@ -251,7 +251,7 @@ Friend Class XrefReference
                 ' errors are ignored; a failing BindXrefs further down then reaches the outer
                 ' catch.
                 ReferenceObject.IsUnloaded = True
-                If IsBindMode Or IsOverlayEnabled Then
+                If IsBindMode Or IsBindInsertMode Then
                     Try
                         Dim L As ObjectIdCollection = New ObjectIdCollection()
                         L.Add(ReferenceObject.Id)
@@ -263,9 +263,9 @@ Friend Class XrefReference
                 End If
                 StatusMessage &= StringTable.GetString29()
             End If
-            ' IsOverlay and IsUnloaded are copied back from the object, so later checks compare
+            ' IsAttached and IsUnloaded are copied back from the object, so later checks compare
             ' against its current state.
-            IsOverlay = Not ReferenceObject.IsFromOverlayReference
+            IsAttached = Not ReferenceObject.IsFromOverlayReference
             IsUnloaded = ReferenceObject.IsUnloaded
             ' Layers brought in by the xref carry the old name followed by the GetString32 text in
             ' the host drawing. They are renamed to keep that prefix matching the new name. Layer
@@ -291,11 +291,11 @@ Friend Class XrefReference
                 End If
             End If
             ' Binding runs last, after path and name are set. The second BindXrefs argument
-            ' selects insert-style binding, used when IsOverlayEnabled is set.
-            If IsBindMode Or IsOverlayEnabled Then
+            ' selects insert-style binding, used when IsBindInsertMode is set.
+            If IsBindMode Or IsBindInsertMode Then
                 Dim L As ObjectIdCollection = New ObjectIdCollection()
                 L.Add(ReferenceObject.Id)
-                D.BindXrefs(L, IsOverlayEnabled)
+                D.BindXrefs(L, IsBindInsertMode)
                 If IsBindMode Then
                     StatusMessage &= StringTable.GetString33()
                 Else
@@ -391,7 +391,7 @@ Friend Class XrefReference
                 If TargetName <> StringTable.GetString21() AndAlso TargetName.ToUpper <> OriginalName.ToUpper Then
                     FENROTOR.FixRefs.Core.AllXPaths.RenameTo(TargetName, ReferenceObject)
                     HandleText = ReferenceObject.Handle.ToString
-                    ReferenceRepairer.GlobalFlag = True
+                    ReferenceRepairer.UnderlayRenamed = True
                 End If
                 If StatusMessage = StringTable.GetString21() Then StatusMessage = StringTable.GetString25()
             End If
