@@ -56,17 +56,17 @@ Friend Class XrefCollector
     End Function
 
     Private Shared Function isLocked(Filename As String) As Boolean
-        Dim UnitTestFails As Boolean
+        Dim locked As Boolean
         Try
             Dim fs = File.Open(Filename, FileMode.Open, FileAccess.Read, FileShare.None)
             fs.Close()
             fs.Dispose()
 
-            UnitTestFails = False
+            locked = False
         Catch
-            UnitTestFails = True
+            locked = True
         End Try
-        Return UnitTestFails
+        Return locked
     End Function
 
     ''' <summary>
@@ -133,7 +133,7 @@ Friend Class XrefCollector
 
         ' The exclusive-open test runs before this class opens the drawing, so this class's own
         ' handle cannot make the file look locked.
-        Dim unlocked As Boolean = isLocked(Filename)
+        Dim locked As Boolean = isLocked(Filename)
 
         Try
             Working = JTBW_AutoCAD.Commons1.OpenDwgAsHiddenDatabase(Filename, saveDoc)
@@ -144,7 +144,7 @@ Friend Class XrefCollector
 
         ' If the file is locked, the CAD doc will be null, and the file is open exclusively. 
         ' OR: if the document exists in CAD and is readonly, we treat as locked.
-        If (saveDoc Is Nothing) AndAlso unlocked OrElse (Not saveDoc Is Nothing AndAlso saveDoc.IsReadOnly) Then
+        If (saveDoc Is Nothing) AndAlso locked OrElse (Not saveDoc Is Nothing AndAlso saveDoc.IsReadOnly) Then
             ' AndAlso binds tighter than OrElse, so this condition is two alternatives. One is a
             ' hidden open of a file another process holds. The other is a read-only document
             ' already open in CAD.
@@ -177,26 +177,26 @@ Friend Class XrefCollector
 
             mOriginalVersion = Working.OriginalFileVersion
 
-            Dim fnext As String
-            Dim attach As Boolean
+            Dim connection As String
+            Dim rawPath As Boolean
             ' One Try covers the whole loop, so a failure stops every later data link. Blocks
             ' below are guarded one at a time instead.
             Try
                 For Each dle As DataLink In ScannedDataLinks
                     Dim Skip = (AllXPaths.ReferenceCount(dle) = 0)
-                    fnext = dle.ConnectionString
-                    attach = False
+                    connection = dle.ConnectionString
+                    rawPath = False
 
                     ' Under Option Compare Text, Like matches case-insensitively with wildcards.
                     If dle.DataAdapterId Like Global.Strings.StringTable.GetString38() Then
-                        fnext = Global.Strings.StringTable.GetString39()
-                        attach = True
+                        connection = Global.Strings.StringTable.GetString39()
+                        rawPath = True
                     End If
 
                     ' Entries are keyed by handle string. Dictionary.Add throws on a duplicate
                     ' handle.
-                    DataLinkRefs.Add(dle.Handle.ToString, New XrefEntry(fnext,
-                                                   dle.Name, False, Skip, dle.Handle.ToString, XrefEntry.XrefState.Detached, Me, FPT.DotDotSlash, attach, False, False))
+                    DataLinkRefs.Add(dle.Handle.ToString, New XrefEntry(connection,
+                                                   dle.Name, False, Skip, dle.Handle.ToString, XrefEntry.XrefState.Detached, Me, FPT.DotDotSlash, rawPath, False, False))
 
                 Next
             Catch ex As System.Exception
@@ -213,7 +213,7 @@ Friend Class XrefCollector
                 End Try
             Next
 
-            Dim ImageName As String
+            Dim handle As String
             Try
                 For Each k In ScannedImageDefs.Keys
                     Dim ri = ScannedImageDefs(k)
@@ -251,11 +251,11 @@ Friend Class XrefCollector
                         reftype = XrefEntry.XrefState.Unspecified
                     End If
 
-                    ImageName = Underlay.Handle.ToString
+                    handle = Underlay.Handle.ToString
 
                     Dim Skip = (AllXPaths.ReferenceCount(Underlay) = 0)
 
-                    UnderlayRefs.Add(ImageName, New XrefEntry(Underlay.SourceFileName, CStr(FileName_DBObjectID.Key), False, Skip, ImageName, reftype, Me, FPT.DotDotSlash, False, False, Not Underlay.Loaded))
+                    UnderlayRefs.Add(handle, New XrefEntry(Underlay.SourceFileName, CStr(FileName_DBObjectID.Key), False, Skip, handle, reftype, Me, FPT.DotDotSlash, False, False, Not Underlay.Loaded))
 
                 Next
             Catch ex As System.Exception
@@ -304,23 +304,23 @@ Friend Class XrefCollector
             Return
         End If
 
-        Dim sshift As Boolean = False
+        Dim needsUpdate As Boolean = False
 
         ' Both loops stop at the first entry needing an update. The drawing is reopened only when
         ' one exists.
         For Each xp As Dictionary(Of String, XrefEntry) In {DataLinkRefs, XrefRefs, UnderlayRefs, RasterRefs, OtherRefs, PendingRefs}
             For Each xp0 As XrefEntry In xp.Values
                 If xp0.NeedsUpdate Then
-                    sshift = True
+                    needsUpdate = True
                     Exit For
                 End If
             Next
-            If sshift Then
+            If needsUpdate Then
                 Exit For
             End If
         Next
 
-        If Not sshift Then
+        If Not needsUpdate Then
             Return
         End If
 
@@ -359,7 +359,7 @@ Friend Class XrefCollector
         Catch
         End Try
 
-        Dim migrated2018 As Boolean = False
+        Dim changed As Boolean = False
         Dim needResetThumbnail As Boolean = False
 
         Using trans
@@ -377,16 +377,16 @@ Friend Class XrefCollector
             Dim rimages As ObjectIdCollection = New ObjectIdCollection
 
 
-            Dim Primarydl2 As DataLink
-            For Each Primarydl As DataLink In ScannedDataLinks
+            Dim linkForWrite As DataLink
+            For Each link As DataLink In ScannedDataLinks
                 Try
                     ' Entries are found by handle, which persists in the DWG between the two
                     ' opens. A missing key is reported per item and the loop goes on.
-                    prim = DataLinkRefs(Primarydl.Handle.ToString)
-                    Primarydl2 = trans.GetObject(Primarydl.ObjectId, OpenMode.ForWrite)
+                    prim = DataLinkRefs(link.Handle.ToString)
+                    linkForWrite = trans.GetObject(link.ObjectId, OpenMode.ForWrite)
 
-                    If prim.ApplyToDataLink(Primarydl2) Then
-                        migrated2018 = True
+                    If prim.ApplyToDataLink(linkForWrite) Then
+                        changed = True
                         needResetThumbnail = True
                     End If
                 Catch ex As System.Exception
@@ -394,23 +394,23 @@ Friend Class XrefCollector
                 End Try
             Next
 
-            For Each Primarybr2 As BlockTableRecord In ScannedBlocks
+            For Each xref As BlockTableRecord In ScannedBlocks
 
 
                 Try
-                    prim = XrefRefs(Primarybr2.Handle.ToString)
-                    Dim Primarybr3 As BlockTableRecord = trans.GetObject(Primarybr2.ObjectId, OpenMode.ForWrite)
+                    prim = XrefRefs(xref.Handle.ToString)
+                    Dim xrefForWrite As BlockTableRecord = trans.GetObject(xref.ObjectId, OpenMode.ForWrite)
 
-                    Dim migrated As Boolean = prim.ApplyToBlockTable(Primarybr3)
+                    Dim migrated As Boolean = prim.ApplyToBlockTable(xrefForWrite)
 
                     If migrated Then
-                        migrated2018 = True
+                        changed = True
 
 
                         ' Only xrefs that stay attached and loaded, with no bind, bind-insert,
                         ' unload or remove request, are reloaded.
-                        If Not (prim.IsBindRequested Or prim.IsBindInsertRequested) AndAlso Not prim.IsUnloadRequested AndAlso Not prim.IsRemoveRequested AndAlso Not Primarybr2.IsUnloaded Then
-                            rblocks.Add(Primarybr2.ObjectId)
+                        If Not (prim.IsBindRequested Or prim.IsBindInsertRequested) AndAlso Not prim.IsUnloadRequested AndAlso Not prim.IsRemoveRequested AndAlso Not xref.IsUnloaded Then
+                            rblocks.Add(xref.ObjectId)
                         End If
                     End If
 
@@ -422,23 +422,23 @@ Friend Class XrefCollector
 
             For Each ri_dict As DictionaryEntry In ScannedImageDefs.Keys
 
-                Dim rimage As RasterImageDef = ScannedImageDefs(ri_dict)
+                Dim imageDef As RasterImageDef = ScannedImageDefs(ri_dict)
 
 
 
                 Try
-                    prim = RasterRefs(rimage.Handle.ToString)
+                    prim = RasterRefs(imageDef.Handle.ToString)
                     ' The entry is removed and added again under prim.XrefHandle, so the key
                     ' follows any handle the apply step sets.
-                    Dim primitive As RasterImageDef = trans.GetObject(rimage.ObjectId, OpenMode.ForWrite)
+                    Dim imageDefForWrite As RasterImageDef = trans.GetObject(imageDef.ObjectId, OpenMode.ForWrite)
                     RasterRefs.Remove(prim.XrefHandle)
 
-                    Dim migrated As Boolean = prim.ApplyToRasterImage(primitive, ri_dict)
+                    Dim migrated As Boolean = prim.ApplyToRasterImage(imageDefForWrite, ri_dict)
                     If migrated Then
-                        migrated2018 = True
+                        changed = True
 
-                        If primitive.IsLoaded Then
-                            rimages.Add(primitive.Id)
+                        If imageDefForWrite.IsLoaded Then
+                            rimages.Add(imageDefForWrite.Id)
                         End If
 
                     End If
@@ -465,11 +465,12 @@ Friend Class XrefCollector
                     prim = UnderlayRefs(handlestring)
                     UnderlayRefs.Remove(prim.XrefHandle)
 
-                    Dim primitive As UnderlayDefinition = trans.GetObject(underlaydef.ObjectId, OpenMode.ForWrite)
+                    ' Opens the definition for write, so that ApplyToUnderlay can change it.
+                    trans.GetObject(underlaydef.ObjectId, OpenMode.ForWrite)
 
                     Dim migrated As Boolean = prim.ApplyToUnderlay(underlaydef, ri_dict, saveDoc)
                     If migrated Then
-                        migrated2018 = True
+                        changed = True
 
                         If Not prim.IsUnloadRequested AndAlso Not prim.IsRemoveRequested Then
                             rimages.Add(underlaydef.Id)
@@ -487,7 +488,7 @@ Friend Class XrefCollector
 
             ' Changes are committed only if something was migrated. Otherwise the transaction is
             ' discarded.
-            If migrated2018 Then
+            If changed Then
                 If needResetThumbnail Then
                     Try
                         ResetThumbnail()
@@ -533,7 +534,7 @@ Friend Class XrefCollector
             ' references.
             saveDoc.Editor.Regen()
 
-            If migrated2018 Then
+            If changed Then
                 ResultMessage = Global.Strings.StringTable.GetString46()
             Else
                 ResultMessage = Global.Strings.StringTable.GetString47()
@@ -541,7 +542,7 @@ Friend Class XrefCollector
             End If
 
         Else
-            If migrated2018 Then
+            If changed Then
 
                 Try
 

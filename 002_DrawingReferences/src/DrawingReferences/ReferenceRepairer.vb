@@ -185,24 +185,24 @@ Namespace DrawingReferences
 				End Try
 				' This is read even when collecting references failed.
 				OriginalVersion = drawingDatabase.OriginalFileVersion
-				Dim notFound As Boolean
+				Dim unused As Boolean
 				Dim aLink As String
-				Dim isFileReadOnly1 As Boolean
+				Dim rawPath As Boolean
 				Try
 					For Each dl As DataLink In AllDataLinksList
-						notFound = AllXPaths.ReferenceCount(dl) = 0
+						unused = AllXPaths.ReferenceCount(dl) = 0
 						aLink = dl.ConnectionString
-						isFileReadOnly1 = False
+						rawPath = False
 						' Data links whose adapter matches this pattern get a fixed link text and
 						' are marked read-only.
 						If dl.DataAdapterId Like StringTable.GetString51() Then
 							aLink = StringTable.GetString52()
-							isFileReadOnly1 = True
+							rawPath = True
 						End If
 						' The handle is the key, so a duplicate handle makes Add throw. Because
 						' the Try wraps the whole loop, the first failure stops collecting the
 						' remaining data links.
-						DataLinkEntries.Add(dl.Handle.ToString, New XrefReference(aLink, dl.Name, False, notFound, dl.Handle.ToString, XrefReference.ReferenceAction.Keep, Me, FilePathTool.RelativePathFormat.DotDotSlash, isFileReadOnly1, False, False))
+						DataLinkEntries.Add(dl.Handle.ToString, New XrefReference(aLink, dl.Name, False, unused, dl.Handle.ToString, XrefReference.ReferenceAction.Keep, Me, FilePathTool.RelativePathFormat.DotDotSlash, rawPath, False, False))
 					Next dl
 				Catch ex As Exception
 					ErrorMessage &= StringTable.GetString53() & ex.Message
@@ -223,8 +223,8 @@ Namespace DrawingReferences
 				Try
 					For Each imageDictionaryEntry In AllRasterImageDefinitions.Keys
 						imageDef = AllRasterImageDefinitions(imageDictionaryEntry)
-						notFound = AllXPaths.ReferenceCount(imageDef) = 0
-						RasterImageEntries.Add(imageDef.Handle.ToString, New XrefReference(imageDef.SourceFileName, CStr(imageDictionaryEntry.Key), False, notFound, imageDef.Handle.ToString, XrefReference.ReferenceAction.Detach, Me, FilePathTool.RelativePathFormat.DotDotSlash, False, False, Not imageDef.IsLoaded))
+						unused = AllXPaths.ReferenceCount(imageDef) = 0
+						RasterImageEntries.Add(imageDef.Handle.ToString, New XrefReference(imageDef.SourceFileName, CStr(imageDictionaryEntry.Key), False, unused, imageDef.Handle.ToString, XrefReference.ReferenceAction.Detach, Me, FilePathTool.RelativePathFormat.DotDotSlash, False, False, Not imageDef.IsLoaded))
 					Next imageDictionaryEntry
 				Catch ex As Exception
 					ErrorMessage &= StringTable.GetString53() & ex.Message
@@ -250,8 +250,8 @@ Namespace DrawingReferences
 							myType = XrefReference.ReferenceAction.None
 						End If
 						handleAsString = underlayDef.Handle.ToString
-						notFound = AllXPaths.ReferenceCount(underlayDef) = 0
-						UnderlayEntries.Add(handleAsString, New XrefReference(underlayDef.SourceFileName, CStr(imageUnderlayEntry.Key), False, notFound, handleAsString, myType, Me, FilePathTool.RelativePathFormat.DotDotSlash, False, False, Not underlayDef.Loaded))
+						unused = AllXPaths.ReferenceCount(underlayDef) = 0
+						UnderlayEntries.Add(handleAsString, New XrefReference(underlayDef.SourceFileName, CStr(imageUnderlayEntry.Key), False, unused, handleAsString, myType, Me, FilePathTool.RelativePathFormat.DotDotSlash, False, False, Not underlayDef.Loaded))
 					Next imageUnderlayEntry
 				Catch ex As Exception
 					ErrorMessage &= StringTable.GetString54() & ex.Message
@@ -338,8 +338,8 @@ Namespace DrawingReferences
 				Catch ex As Exception
 					ErrorMessage = ex.Message
 				End Try
-				Dim AddedXrefs As New ObjectIdCollection ' ObjectIdCollection para agregar los Xref encontrados
-				Dim AddedRasterImageDefs As New ObjectIdCollection ' ObjectIdCollection para agregar las definiciones de imagenes y underlays
+				Dim XrefsToReload As New ObjectIdCollection ' Xref que se recargan
+				Dim DefinitionsToReload As New ObjectIdCollection ' definiciones de imagenes y underlays que se recargan
 				'DataLink
 				For Each datalink As DataLink In AllDataLinksList
 					Try
@@ -358,27 +358,27 @@ Namespace DrawingReferences
 				Next datalink
 
 				'Xref
-				For Each primer As BlockTableRecord In AllXrefsList
+				For Each xref As BlockTableRecord In AllXrefsList
 					Try
-						Q = XrefEntries(primer.Handle.ToString)
-						Dim layout As BlockTableRecord = DirectCast(tr.GetObject(primer.ObjectId, OpenMode.ForWrite), BlockTableRecord)
-						If Q.TryUpdateBlockReference(layout) Then
+						Q = XrefEntries(xref.Handle.ToString)
+						Dim xrefForWrite As BlockTableRecord = DirectCast(tr.GetObject(xref.ObjectId, OpenMode.ForWrite), BlockTableRecord)
+						If Q.TryUpdateBlockReference(xrefForWrite) Then
 							changed = True
 							' Xrefs bound or bound as inserts are never queued for reload.
 							' Unload-mode xrefs are always queued. Others are queued only when
 							' they are not being removed and are currently loaded.
 							If Not (Q.IsBindMode Or Q.IsBindInsertMode) Then
 								If Q.IsUnloadMode Then
-									AddedXrefs.Add(primer.ObjectId)
-								ElseIf Not Q.IsRemoval AndAlso Not primer.IsUnloaded Then
-									AddedXrefs.Add(primer.ObjectId)
+									XrefsToReload.Add(xref.ObjectId)
+								ElseIf Not Q.IsRemoval AndAlso Not xref.IsUnloaded Then
+									XrefsToReload.Add(xref.ObjectId)
 								End If
 							End If
 						End If
 					Catch ex As Exception
 						JTBW_AutoCAD.Commons1.ThisEditor.WriteMessage(StringTable.GetString56() & ex.Message)
 					End Try
-				Next primer
+				Next xref
 
 				'RasterImage
 				For Each im As DictionaryEntry In AllRasterImageDefinitions.Keys
@@ -387,12 +387,12 @@ Namespace DrawingReferences
 						Q = RasterImageEntries(imageDef.Handle.ToString)
 						' The entry is taken out and re-added after the update under Q.HandleText,
 						' so its key follows the handle text the entry holds afterwards.
-						Dim i As RasterImageDef = DirectCast(tr.GetObject(imageDef.ObjectId, OpenMode.ForWrite), RasterImageDef)
+						Dim imageDefForWrite As RasterImageDef = DirectCast(tr.GetObject(imageDef.ObjectId, OpenMode.ForWrite), RasterImageDef)
 						RasterImageEntries.Remove(Q.HandleText)
-						If Q.TryUpdateRasterImage(i, im) Then
+						If Q.TryUpdateRasterImage(imageDefForWrite, im) Then
 							changed = True
-							If i.IsLoaded Then
-								AddedRasterImageDefs.Add(i.Id)
+							If imageDefForWrite.IsLoaded Then
+								DefinitionsToReload.Add(imageDefForWrite.Id)
 							End If
 						End If
 
@@ -410,12 +410,13 @@ Namespace DrawingReferences
 						strhandle = underlayDefinition.Handle.ToString
 						Q = UnderlayEntries(strhandle)
 						UnderlayEntries.Remove(Q.HandleText)
-						Dim lndef As UnderlayDefinition = DirectCast(tr.GetObject(underlayDefinition.ObjectId, OpenMode.ForWrite), UnderlayDefinition)
+						' Opens the definition for write, so that TryUpdateUnderlay can change it.
+						tr.GetObject(underlayDefinition.ObjectId, OpenMode.ForWrite)
 						If Q.TryUpdateUnderlay(underlayDefinition, ul, original_document) Then
 							changed = True
 							' Underlays being unloaded or removed are not reloaded.
 							If Not (Q.IsUnloadMode OrElse Q.IsRemoval) Then
-								AddedRasterImageDefs.Add(underlayDefinition.Id)
+								DefinitionsToReload.Add(underlayDefinition.Id)
 							End If
 						End If
 						UnderlayEntries.Add(Q.HandleText, Q)
@@ -436,18 +437,18 @@ Namespace DrawingReferences
 					' A lock exists only when the drawing is open in the editor. There the changed
 					' references are reloaded in place; a closed file is saved instead.
 					If lck IsNot Nothing Then
-						If Not AddedXrefs.Count = 0 Then
+						If Not XrefsToReload.Count = 0 Then
 							Try
 								' A failed reload is ignored so that it does not prevent the
 								' commit of the updates already made.
-								drawingDatabase.ReloadXrefs(AddedXrefs)
+								drawingDatabase.ReloadXrefs(XrefsToReload)
 							Catch ex As Exception
 
 							End Try
 						End If
-						If Not AddedRasterImageDefs.Count = 0 Then
+						If Not DefinitionsToReload.Count = 0 Then
 							Try
-								drawingDatabase.ReloadXrefs(AddedRasterImageDefs)
+								drawingDatabase.ReloadXrefs(DefinitionsToReload)
 							Catch ex As Exception
 
 							End Try
