@@ -4,18 +4,18 @@ Imports FENROTOR.FixRefs.Core
 Namespace DrawingReferences
 ''' <summary>
 ''' Lists drawings and their path rows. Each FilePathsGrid row's Tag holds the XrefReference it was
-''' built from; UpdateRow, RowUnSetEmpty, TransferPath and EditPath all read it back, so every data
-''' row must keep that Tag.
+''' built from; UpdateRow, CopyRowsToReferences, TransferPath and EditPath all read it back, so
+''' every data row must keep that Tag.
 ''' </summary>
 Friend Class DrawingReferenceForm
-    Dim Releases As List(Of ReferenceRepairer)
+    Dim LoadedDrawings As List(Of ReferenceRepairer)
     Dim datagridSpreadsheet As Toolbox.datagridSpreadsheet
-    Dim TitleCellStyle As DataGridViewCellStyle
+    Dim WarningCellStyle As DataGridViewCellStyle
     ''' <summary>
     ''' While True, OnModified ignores Modified events. It is held during the row fill and during
     ''' OnModified's own pass, so UpdateRow's cell writes cannot start another full pass.
     ''' </summary>
-    Dim RowChangeBuffer As Boolean
+    Dim IgnoreModified As Boolean
     Public Sub New()
         InitializeComponent()
     End Sub
@@ -36,7 +36,7 @@ Friend Class DrawingReferenceForm
         ObjectNameColumn.ReadOnly = True
         ObjectTypeColumn.ReadOnly = True
 
-        Me.Releases = drawings
+        Me.LoadedDrawings = drawings
 
         ' On a reload, close the earlier undo list and drop the handler first. It is added again
         ' below, so without the removal OnModified would run twice per change.
@@ -51,8 +51,8 @@ Friend Class DrawingReferenceForm
 
         ' Cleared again just before RowChanged, so Modified events raised while rows are being
         ' created are ignored.
-        RowChangeBuffer = True
-        For Each dwg In Me.Releases
+        IgnoreModified = True
+        For Each dwg In Me.LoadedDrawings
 
             Dim dwgRow As DataGridViewRow
             Dim index As Integer = Me.DrawingsGrid.Rows.Add()
@@ -105,8 +105,8 @@ Friend Class DrawingReferenceForm
 
             'XrefFix hide fixed.
             If validated AndAlso dwg.StatusMessage = StringTable.GetString21() Then
-                ' Hidden rows are later treated by RowUnSetEmpty as excluded, and their references
-                ' are reset to the original path.
+                ' Hidden rows are later treated by CopyRowsToReferences as excluded, and their
+                ' references are reset to the original path.
                 For Each path In pathlist
                     path.Visible = False
                 Next
@@ -125,8 +125,8 @@ Friend Class DrawingReferenceForm
 
         ' Must follow helper creation because it copies cellstyleLocked. The red copy marks
         ' missing paths and detach requests.
-        TitleCellStyle = New DataGridViewCellStyle(datagridSpreadsheet.cellstyleLocked)
-        TitleCellStyle.ForeColor = Drawing.Color.Red
+        WarningCellStyle = New DataGridViewCellStyle(datagridSpreadsheet.cellstyleLocked)
+        WarningCellStyle.ForeColor = Drawing.Color.Red
 
 
         If validated = False Then
@@ -144,7 +144,7 @@ Friend Class DrawingReferenceForm
 
         Dim colWidth As Single = FixedPathColumn.Width
         ' From here on, user edits reach OnModified and re-evaluate the rows.
-        RowChangeBuffer = False
+        IgnoreModified = False
 
         If validated = False Then
             RowChanged(True)
@@ -221,45 +221,45 @@ Friend Class DrawingReferenceForm
     ''' Any modification re-evaluates all rows, not only the edited one.
     ''' </summary>
     Private Sub OnModified(ByVal sender As Object, ByVal e As EventArgs)
-        If RowChangeBuffer Then
+        If IgnoreModified Then
             'wait
         Else
-            RowChangeBuffer = True
+            IgnoreModified = True
             RowChanged(False)
-            RowChangeBuffer = False
+            IgnoreModified = False
         End If
     End Sub
 
     ''' <summary>
-    ''' Adds the row to FilePathsGrid and returns it. FilePath.Owner must be set. Attached
+    ''' Adds the row to FilePathsGrid and returns it. The reference's Owner must be set. Name-locked
     ''' references get a locked name cell, and references using their original path get a locked
     ''' path cell.
     ''' </summary>
-    Private Function CreatPathRow(ByVal FilePath As XrefReference) As DataGridViewRow
-        Dim FileName As String = System.IO.Path.GetFileName(FilePath.Owner.FilePath)
+    Private Function CreatPathRow(ByVal reference As XrefReference) As DataGridViewRow
+        Dim FileName As String = System.IO.Path.GetFileName(reference.Owner.FilePath)
         Dim index As Integer = Me.FilePathsGrid.Rows.Add()
         Dim pathRow As DataGridViewRow = Me.FilePathsGrid.Rows.Item(index)
 
         pathRow.Cells(ParentDrawingsColumn.Index).Value = FileName
-        pathRow.Cells(ParentDrawingsColumn.Index).ToolTipText = FilePath.Owner.FilePath
+        pathRow.Cells(ParentDrawingsColumn.Index).ToolTipText = reference.Owner.FilePath
 
-        pathRow.Cells(ExistingPathColumn.Index).Value = FilePath.OriginalPath
-        pathRow.Cells(FixedPathColumn.Index).Value = FilePath.ResolvedPath
-        pathRow.Cells(StatusColumn.Index).Value = FilePath.StatusMessage
-        pathRow.Cells(ObjectTypeColumn.Index).Value = FilePath.DescribeAction
-        pathRow.Cells(ObjectNameColumn.Index).Value = FilePath.OriginalName
-        pathRow.Cells(FixedNameColumn.Index).Value = FilePath.TargetName
+        pathRow.Cells(ExistingPathColumn.Index).Value = reference.OriginalPath
+        pathRow.Cells(FixedPathColumn.Index).Value = reference.ResolvedPath
+        pathRow.Cells(StatusColumn.Index).Value = reference.StatusMessage
+        pathRow.Cells(ObjectTypeColumn.Index).Value = reference.DescribeAction
+        pathRow.Cells(ObjectNameColumn.Index).Value = reference.OriginalName
+        pathRow.Cells(FixedNameColumn.Index).Value = reference.TargetName
 
-        Me.SetRowStatus(pathRow, FilePath)
+        Me.SetRowStatus(pathRow, reference)
 
-        If FilePath.IsNameLocked = True Then
+        If reference.IsNameLocked = True Then
             pathRow.Cells(FixedNameColumn.Index).ReadOnly = True
         End If
-        If FilePath.UsesOriginalPath = True Then
+        If reference.UsesOriginalPath = True Then
             pathRow.Cells(FixedPathColumn.Index).ReadOnly = True
         End If
 
-        pathRow.Tag = FilePath
+        pathRow.Tag = reference
         Return pathRow
     End Function
     ''' <summary>
@@ -286,8 +286,8 @@ Friend Class DrawingReferenceForm
     End Sub
 
     ''' <summary>
-    ''' Cell edits are first copied into the references (RowUnSetEmpty), then each drawing is fixed.
-    ''' The grid is then reloaded in validated mode with editing disabled.
+    ''' Cell edits are first copied into the references (CopyRowsToReferences), then each drawing is
+    ''' fixed. The grid is then reloaded in validated mode with editing disabled.
     ''' </summary>
     Private Sub OkButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OkButton.Click
         Toolbox.MessageBoxX.Title = My.Application.Info.ProductName
@@ -298,19 +298,19 @@ Friend Class DrawingReferenceForm
         Dim bar As New Toolbox.ProgressionBarX(Nothing)
         Autodesk.AutoCAD.ApplicationServices.Application.ShowModelessDialog(bar.DisplayForm)
         Dim noprompt As Boolean = FENROTOR.FixRefs.Core.md_Commands.GetPrompt
-        Me.RowUnSetEmpty()
+        Me.CopyRowsToReferences()
         ' Cleared before the loop and checked after the reload, so the final message reflects this
         ' run only.
         ReferenceRepairer.UnderlayRenamed = False
 
-        For Each drawing As ReferenceRepairer In Releases
+        For Each drawing As ReferenceRepairer In LoadedDrawings
             count += 1
             If drawing.IsSettingsFile Then
                 ' Progress is count over total times 100, rounded; for example, drawing 3 of 12
                 ' gives 25 and 1 of 3 gives 33.
-                bar.Running(StringTable.GetString164() & drawing.FilePath, CInt(count / Releases.Count * 100))
+                bar.Running(StringTable.GetString164() & drawing.FilePath, CInt(count / LoadedDrawings.Count * 100))
             Else
-                bar.Running(StringTable.GetString165() & drawing.FilePath, CInt(count / Releases.Count * 100))
+                bar.Running(StringTable.GetString165() & drawing.FilePath, CInt(count / LoadedDrawings.Count * 100))
             End If
 
             ' Unless igoredrop is set or noprompt is True, the loop stops at the 11th drawing
@@ -323,7 +323,7 @@ Friend Class DrawingReferenceForm
             ' loop moves on to the next drawing.
             Try
                 If drawing.CountReferences > 0 Then
-                    Me.SetSaveStatus(drawing)
+                    Me.FixDrawing(drawing)
                 End If
             Catch ex As Exception
                 JTBW_AutoCAD.Commons1.ThisEditor.WriteMessage(StringTable.GetString167() & ex.Message & StringTable.GetString12())
@@ -344,7 +344,7 @@ Friend Class DrawingReferenceForm
         EditButton.Enabled = False
         CancelButton.Text = StringTable.GetString168()
 
-        LoadDrawings(Releases, True)
+        LoadDrawings(LoadedDrawings, True)
 
         If ReferenceRepairer.UnderlayRenamed Then
 
@@ -355,7 +355,7 @@ Friend Class DrawingReferenceForm
         Me.Enabled = True
     End Sub
 
-    Private Sub SetSaveStatus(ByVal drawing As ReferenceRepairer)
+    Private Sub FixDrawing(ByVal drawing As ReferenceRepairer)
         drawing.ApplyFixes()
     End Sub
 
@@ -365,7 +365,7 @@ Friend Class DrawingReferenceForm
     ''' flag cleared. Visible rows copy the fixed path and name cells into the reference, unless the
     ''' cell is Nothing, equals the GetString21 value, or the reference locks that field.
     ''' </summary>
-    Private Sub RowUnSetEmpty()
+    Private Sub CopyRowsToReferences()
         Dim path As XrefReference
         For Each row As DataGridViewRow In Me.FilePathsGrid.Rows
             If row Is datagridSpreadsheet.filterrow Then
@@ -452,82 +452,82 @@ Friend Class DrawingReferenceForm
         Dim PathMissing As Boolean
         If path IsNot Nothing Then
 
-            Dim ExistingFullPath As String = StringTable.GetString21()
-            Dim ExistingSubPath As String = StringTable.GetString21()
+            Dim FixedPath As String = StringTable.GetString21()
+            Dim ExistingPath As String = StringTable.GetString21()
+            Dim FixedName As String = StringTable.GetString21()
             Dim ExistingName As String = StringTable.GetString21()
-            Dim ExistingSubName As String = StringTable.GetString21()
 
-            ExistingSubPath = row.Cells.Item(ExistingPathColumn.Index).Value.ToString
-            ExistingSubName = row.Cells.Item(ObjectNameColumn.Index).Value.ToString
+            ExistingPath = row.Cells.Item(ExistingPathColumn.Index).Value.ToString
+            ExistingName = row.Cells.Item(ObjectNameColumn.Index).Value.ToString
 
             ' A Nothing cell value throws on ToString and leaves the default in place.
             Try
-                ExistingFullPath = row.Cells.Item(FixedPathColumn.Index).Value.ToString
+                FixedPath = row.Cells.Item(FixedPathColumn.Index).Value.ToString
             Catch : End Try
             Try
-                ExistingName = row.Cells.Item(FixedNameColumn.Index).Value.ToString
+                FixedName = row.Cells.Item(FixedNameColumn.Index).Value.ToString
             Catch : End Try
 
-            If ExistingFullPath = StringTable.GetString21() Then
-                ExistingFullPath = ExistingSubPath
+            If FixedPath = StringTable.GetString21() Then
+                FixedPath = ExistingPath
             End If
-            If ExistingName = StringTable.GetString21() Then
-                ExistingName = ExistingSubName
+            If FixedName = StringTable.GetString21() Then
+                FixedName = ExistingName
             End If
 
-            Dim SimpleCorrect As Boolean = True
+            Dim NoChange As Boolean = True
             row.Cells.Item(StatusColumn.Index).Style = datagridSpreadsheet.cellstyleLocked
 
-            If ExistingFullPath.ToLower <> ExistingSubPath.ToLower Then
-                SimpleCorrect = False
+            If FixedPath.ToLower <> ExistingPath.ToLower Then
+                NoChange = False
                 datagridSpreadsheet.HighlightThis(row.Cells(FixedPathColumn.Index), True)
             Else
                 datagridSpreadsheet.HighlightThis(row.Cells(FixedPathColumn.Index), False)
             End If
-            If ExistingSubName.ToUpper = ExistingName.ToUpper Then
+            If ExistingName.ToUpper = FixedName.ToUpper Then
                 datagridSpreadsheet.HighlightThis(row.Cells(FixedNameColumn.Index), False)
             Else
-                SimpleCorrect = False
+                NoChange = False
                 datagridSpreadsheet.HighlightThis(row.Cells(FixedNameColumn.Index), True)
             End If
 
             'test if file or path exist
             If Not path.UsesOriginalPath Then
-                If FilePathTool.PathIsRelative(ExistingFullPath) Then
-                    ExistingFullPath = FilePathTool.FixRelativePath2Abs(ExistingFullPath, CStr(path.SourceDirectory), FENROTOR.FixRefs.Core.FilePathTool.RelativePathFormat.Dot)
+                If FilePathTool.PathIsRelative(FixedPath) Then
+                    FixedPath = FilePathTool.FixRelativePath2Abs(FixedPath, CStr(path.SourceDirectory), FENROTOR.FixRefs.Core.FilePathTool.RelativePathFormat.Dot)
                 End If
-                Dim test_index As Integer = ExistingFullPath.IndexOf(StringTable.GetString23())
+                Dim test_index As Integer = FixedPath.IndexOf(StringTable.GetString23())
                 If test_index >= 0 Then
-                    ExistingFullPath = ExistingFullPath.Substring(0, test_index)
+                    FixedPath = FixedPath.Substring(0, test_index)
                 End If
-                PathMissing = Not FileIO.FileSystem.FileExists(ExistingFullPath) AndAlso Not FileIO.FileSystem.DirectoryExists(ExistingFullPath)
+                PathMissing = Not FileIO.FileSystem.FileExists(FixedPath) AndAlso Not FileIO.FileSystem.DirectoryExists(FixedPath)
             End If
 
-            Dim eText As String = StringTable.GetString21()
+            Dim statusText As String = StringTable.GetString21()
             If path.IsUnused Then
-                eText = StringTable.GetString171()
+                statusText = StringTable.GetString171()
             End If
-            ' Any pending action clears SimpleCorrect through the ByRef argument.
-            SetRowStatus(row, path, SimpleCorrect)
+            ' Any pending action clears NoChange through the ByRef argument.
+            SetRowStatus(row, path, NoChange)
 
 
-            If SimpleCorrect = True Then
-                If eText = StringTable.GetString21() Then
-                    eText = StringTable.GetString172()
+            If NoChange = True Then
+                If statusText = StringTable.GetString21() Then
+                    statusText = StringTable.GetString172()
                 Else
-                    eText += StringTable.GetString173()
+                    statusText += StringTable.GetString173()
                 End If
             End If
             If PathMissing Then
-                If eText = StringTable.GetString21() Then
-                    eText = StringTable.GetString174()
+                If statusText = StringTable.GetString21() Then
+                    statusText = StringTable.GetString174()
                 Else
-                    eText += StringTable.GetString175()
+                    statusText += StringTable.GetString175()
                 End If
-                row.Cells(StatusColumn.Index).Style = TitleCellStyle
+                row.Cells(StatusColumn.Index).Style = WarningCellStyle
             End If
 
-            row.Cells.Item(StatusColumn.Index).Value = eText
+            row.Cells.Item(StatusColumn.Index).Value = statusText
 
             datagridSpreadsheet.HighlightThis(row.Cells(AttachColumn.Index), row.Cells(AttachColumn.Index).Value.ToString.Contains(StringTable.GetString176()))
         End If
@@ -537,7 +537,7 @@ Friend Class DrawingReferenceForm
     ''' style. Removal overrides every other flag. A pending reload suppresses the unload note, and
     ''' an unload is flagged only when not already unloaded.
     ''' </summary>
-    Private Sub SetRowStatus(ByVal row As DataGridViewRow, ByVal path As XrefReference, ByRef SimpleCorrect As Boolean)
+    Private Sub SetRowStatus(ByVal row As DataGridViewRow, ByVal path As XrefReference, ByRef NoChange As Boolean)
         row.Cells.Item(AttachColumn.Index).Style = datagridSpreadsheet.cellstyleLocked
 
         If path.Action = XrefReference.ReferenceAction.Keep OrElse path.Action = XrefReference.ReferenceAction.Overlay OrElse path.Action = XrefReference.ReferenceAction.Ignore OrElse path.Action = XrefReference.ReferenceAction.None Then
@@ -545,9 +545,9 @@ Friend Class DrawingReferenceForm
         End If
 
         If path.IsRemoval = True Then
-            SimpleCorrect = False
+            NoChange = False
             row.Cells.Item(AttachColumn.Index).Value = StringTable.GetString177()
-            row.Cells.Item(AttachColumn.Index).Style = TitleCellStyle
+            row.Cells.Item(AttachColumn.Index).Style = WarningCellStyle
             Exit Sub
         End If
 
@@ -557,7 +557,7 @@ Friend Class DrawingReferenceForm
             ' A difference between IsAttachMode and IsAttached means the attach type is to be
             ' switched.
             If path.IsAttached <> path.IsAttachMode Then
-                SimpleCorrect = False
+                NoChange = False
                 Dim rText As String
                 If path.IsAttachMode Then
                     rText = StringTable.GetString178()
@@ -569,21 +569,21 @@ Friend Class DrawingReferenceForm
             End If
 
             If path.IsBindMode Then
-                SimpleCorrect = False
+                NoChange = False
                 row.Cells.Item(AttachColumn.Index).Value = row.Cells.Item(AttachColumn.Index).Value.ToString + StringTable.GetString180()
             ElseIf path.IsBindInsertMode Then
-                SimpleCorrect = False
+                NoChange = False
                 row.Cells.Item(AttachColumn.Index).Value = row.Cells.Item(AttachColumn.Index).Value.ToString + StringTable.GetString181()
             End If
         End If
 
         If path.IsReloadMode Then
-            SimpleCorrect = False
+            NoChange = False
             row.Cells.Item(AttachColumn.Index).Value = row.Cells.Item(AttachColumn.Index).Value.ToString + StringTable.GetString182()
             Exit Sub
         Else
             If Not path.IsUnloaded AndAlso path.IsUnloadMode Then
-                SimpleCorrect = False
+                NoChange = False
                 row.Cells.Item(AttachColumn.Index).Value = row.Cells.Item(AttachColumn.Index).Value.ToString + StringTable.GetString183()
             End If
         End If
@@ -611,14 +611,14 @@ Friend Class DrawingReferenceForm
         End If
 
         If DrawToOpen <> StringTable.GetString21() Then
-            Dim isXl As Boolean = System.IO.Path.GetExtension(DrawToOpen).ToLower = StringTable.GetString184()
+            Dim isSettingsFile As Boolean = System.IO.Path.GetExtension(DrawToOpen).ToLower = StringTable.GetString184()
             ' The folder button, or a file whose extension matches GetString184 ignoring case,
             ' starts an external process. Otherwise an open document whose Name matches exactly is
             ' activated, or the drawing is opened for writing.
-            If Sender Is Me.OpenFolderButton OrElse isXl Then
+            If Sender Is Me.OpenFolderButton OrElse isSettingsFile Then
                 Process.Start(New ProcessStartInfo With {.FileName = StringTable.GetString185(), .Arguments = StringTable.GetString186() & DrawToOpen & StringTable.GetString187()})
             Else
-                If Not isXl Then
+                If Not isSettingsFile Then
                     For Each doc As Autodesk.AutoCAD.ApplicationServices.Document In Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager
                         If doc.Name = DrawToOpen Then
                             Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument = doc
@@ -765,9 +765,9 @@ Friend Class DrawingReferenceForm
 
             Dim FullPath As String = path.OriginalPath
             'compute path before change
-            Dim inti As Integer = FullPath.IndexOf(StringTable.GetString23())
-            If inti > 0 Then
-                FullPath = FullPath.Substring(0, inti)
+            Dim rangeStart As Integer = FullPath.IndexOf(StringTable.GetString23())
+            If rangeStart > 0 Then
+                FullPath = FullPath.Substring(0, rangeStart)
             End If
             If FENROTOR.FixRefs.Core.FilePathTool.PathIsRelative(FullPath) Then
                 FullPath = FilePathTool.FixRelativePath2Abs(FullPath, CStr(path.SourceDirectory), FENROTOR.FixRefs.Core.FilePathTool.RelativePathFormat.Dot)
@@ -798,9 +798,9 @@ Friend Class DrawingReferenceForm
             If currentPath = StringTable.GetString21() Then
                 currentPath = FullPath
             Else
-                inti = currentPath.IndexOf(StringTable.GetString23())
-                If inti > 0 Then
-                    currentPath = currentPath.Substring(0, inti)
+                rangeStart = currentPath.IndexOf(StringTable.GetString23())
+                If rangeStart > 0 Then
+                    currentPath = currentPath.Substring(0, rangeStart)
                 End If
                 If FENROTOR.FixRefs.Core.FilePathTool.PathIsRelative(currentPath) Then
                     currentPath = FilePathTool.FixRelativePath2Abs(currentPath, CStr(path.SourceDirectory), FENROTOR.FixRefs.Core.FilePathTool.RelativePathFormat.Dot)
