@@ -1,6 +1,5 @@
 Imports System.IO
 Imports App.Strings
-Imports DrawingReferences
 Imports Toolbox
 
 Namespace FENROTOR.FixRefs.Core
@@ -111,7 +110,6 @@ Public Class FileSearchClass
     Private Sub RecursiveSearch(ByVal FileDirFolder As DirectoryInfo)
         Dim SearchPattern As String
         Try
-            Dim dummy = New DrawingReferenceForm()
             Application.DoEvents()
             If MessageBoxX.mProgBar.CancelClicked Then
                 Exit Sub
