@@ -3,7 +3,7 @@ Imports DrawingReferences
 Imports FENROTOR.FixRefs.Core
 Imports Format = FENROTOR.FixRefs.Core.FilePathTool.RelativePathFormat
 
-''' <summary>The rules that the jobs rest on: paths, what needs fixing, and what OK writes.</summary>
+''' <summary>The rules that the tasks rest on: paths, what needs fixing, and what OK writes.</summary>
 Public Class RuleTests
     Private Shared Function Repair(file As String, change As Action(Of ReferenceRepairer)) As ReferenceRepairer
         Dim repairer As New ReferenceRepairer(file)

@@ -1,7 +1,7 @@
 Imports Xrefs
 
-''' <summary>Part 001's own pair, which reads and writes a drawing's references as App's pair does.</summary>
-Public Class XrefsPartTests
+''' <summary>The core's own pair, which reads and writes a drawing's references as App's pair does.</summary>
+Public Class XrefCollectorTests
     <Fact>
     Public Sub Collector_ListsTheReferencesAndSavesWhatWasChanged()
         Using f As New Folder()

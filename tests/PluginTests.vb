@@ -3,8 +3,8 @@ Imports Autodesk.AutoCAD.ApplicationServices
 Imports DrawingReferences
 Imports FENROTOR.FixRefs.Core
 
-''' <summary>One test for each job of the plug-in, through the classes as the program joins them.</summary>
-Public Class JobTests
+''' <summary>One test for each task of the plug-in, through the classes as the program joins them.</summary>
+Public Class PluginTests
     Private Shared ReadOnly Plan As XElement =
         <drawing version="AC1015">
             <layer name="0"/>
@@ -37,9 +37,9 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job1_HostLoadsThePluginFromItsFolderRunsItsCommandAndUnloadsIt()
+    Public Sub HostLoadsThePluginFromItsFolderRunsItsCommandAndUnloadsIt()
         Using f As New Folder()
-            Dim bin As String = IO.Path.GetDirectoryName(GetType(JobTests).Assembly.Location)
+            Dim bin As String = IO.Path.GetDirectoryName(GetType(PluginTests).Assembly.Location)
             For Each name In {"App.dll", "Xrefs.dll"}
                 IO.File.Copy(IO.Path.Combine(bin, name), IO.Path.Combine(f.Path, name))
             Next
@@ -66,7 +66,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job2_CommandSearchesTheFolderAndShowsItsDrawingsAndSettingsFiles()
+    Public Sub CommandSearchesTheFolderAndShowsItsDrawingsAndSettingsFiles()
         Using f As New Folder()
             f.Save("plan.dwg", Plan)
             f.Save("sub/base.dwg", <drawing version="AC1027"/>)
@@ -95,7 +95,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job3_DrawingsTabShowsOpenStatusAndVersion()
+    Public Sub DrawingsTabShowsOpenStatusAndVersion()
         Using f As New Folder()
             Dim broken As String = f.File("broken.dwg", "not a drawing")
             Dim empty As String = f.Save("empty.dwg", <drawing version="AC1027"><layer name="0"/></drawing>)
@@ -112,7 +112,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job4_PathsTabListsEachReferenceUnderAFilterRowWithNumbersZebraAndLockedCells()
+    Public Sub PathsTabListsEachReferenceUnderAFilterRowWithNumbersZebraAndLockedCells()
         Using f = PlanFolder()
             Dim dxe As String = f.Save("list.dxe", <dataextraction><folder path="/data"/><file path="/data/a.dwg"/></dataextraction>)
             Dim form = Ui.Dialog(IO.Path.Combine(f.Path, "plan.dwg"), dxe)
@@ -142,7 +142,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job5_EditingACellReevaluatesTheRowsAndUndoBringsItBack()
+    Public Sub EditingACellReevaluatesTheRowsAndUndoBringsItBack()
         Using f = PlanFolder()
             Dim form = Ui.Dialog(IO.Path.Combine(f.Path, "plan.dwg"))
             Dim row = Ui.PathRow(form, "Photo")
@@ -169,7 +169,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job6_ToRelativeAndToAbsoluteConvertTheSelectedRowsButNotSettingsFiles()
+    Public Sub ToRelativeAndToAbsoluteConvertTheSelectedRowsButNotSettingsFiles()
         Using f = PlanFolder()
             Dim dxe As String = f.Save("list.dxe", <dataextraction><folder path="/data"/></dataextraction>)
             Dim form = Ui.Dialog(IO.Path.Combine(f.Path, "plan.dwg"), dxe)
@@ -190,7 +190,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job7_EditDialogReplacesInTheSelectedRowsRemembersItsFieldsAndRefusesBothFixedOptions()
+    Public Sub EditDialogReplacesInTheSelectedRowsRemembersItsFieldsAndRefusesBothFixedOptions()
         Using f = PlanFolder()
             Dim form = Ui.Dialog(IO.Path.Combine(f.Path, "plan.dwg"))
             ReplaceInPhotoAndSurvey(form, "p", "P")
@@ -214,7 +214,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job8_OkSavesClosedDrawingsReloadsOpenOnesAndRewritesSettingsFiles()
+    Public Sub OkSavesClosedDrawingsReloadsOpenOnesAndRewritesSettingsFiles()
         Using f = PlanFolder()
             f.File("photo2.png")
             Dim closed As String = IO.Path.Combine(f.Path, "plan.dwg")
@@ -240,7 +240,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job9_OpenDrawingActivatesOrOpensItAndOpenFolderStartsExplorer()
+    Public Sub OpenDrawingActivatesOrOpensItAndOpenFolderStartsExplorer()
         Using f = PlanFolder()
             Dim planFile As String = IO.Path.Combine(f.Path, "plan.dwg")
             Dim shown As String = IO.Path.Combine(f.Path, "shown.txt")
@@ -272,7 +272,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job10_DrawingHeldByAnotherProcessOrOpenReadOnlyShowsTheReadOnlyError()
+    Public Sub DrawingHeldByAnotherProcessOrOpenReadOnlyShowsTheReadOnlyError()
         Using f = PlanFolder()
             Dim held As String = IO.Path.Combine(f.Path, "plan.dwg")
             Dim readOnlyDoc As String = f.Save("ro/plan.dwg", Plan)
