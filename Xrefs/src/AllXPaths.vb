@@ -25,7 +25,7 @@ Public Class AllXPaths
         Dim graphx As XrefGraph = dwgdata.GetHostDwgXrefGraph(True)
         ' A depth-first walk from the root comes first, so parents are listed before the drawings
         ' nested in them. The loop below then adds any node that the walk did not reach.
-        DocShowAllX(graphx.RootNode, allXFSnodes)
+        AddNestedNodes(graphx.RootNode, allXFSnodes)
         ' Loop through the graph's XREF nodes, collecting each one not yet in the list
         For i As Integer = 0 To graphx.NumNodes - 1
             Dim node As XrefGraphNode = graphx.GetXrefNode(i)
@@ -41,7 +41,7 @@ Public Class AllXPaths
         Return allXFSnodes
     End Function
 
-    Private Shared Sub DocShowAllX(node As GraphNode, allXFSnodes As List(Of XrefGraphNode))
+    Private Shared Sub AddNestedNodes(node As GraphNode, allXFSnodes As List(Of XrefGraphNode))
         ' Loop through the graph node's children nodes recursively, collecting each
         For i As Integer = 0 To node.NumOut - 1
             Dim graphnod As XrefGraphNode = DirectCast(node.Out(i), XrefGraphNode)
@@ -51,7 +51,7 @@ Public Class AllXPaths
             If allXFSnodes.Contains(graphnod) Then 'già cè
             Else
                 allXFSnodes.Add(graphnod)
-                DocShowAllX(graphnod, allXFSnodes) ' Recursively call DocShowAllX() for nested XREFs
+                AddNestedNodes(graphnod, allXFSnodes) ' Recursively call AddNestedNodes() for nested XREFs
             End If
         Next
     End Sub
@@ -449,9 +449,9 @@ Public Class AllXPaths
         ' Vedi Rinominare: permette di modificare il nome della figura senza indicare dove si trova. Il rinominare mantiene il percorso
         ' bisogna creare  Raster
         Dim tr As Transaction = raster.Database.TransactionManager.TopTransaction
-        Dim idlayer As ObjectId = RasterImageDef.GetImageDictionary(raster.Database)
+        Dim imageDictId As ObjectId = RasterImageDef.GetImageDictionary(raster.Database)
         ' The image dictionary is opened for write so that the copy can be added to it.
-        Dim dirtyLayers As DBDictionary = DirectCast(tr.GetObject(idlayer, OpenMode.ForWrite), DBDictionary)
+        Dim imageDictionary As DBDictionary = DirectCast(tr.GetObject(imageDictId, OpenMode.ForWrite), DBDictionary)
         ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''WRITE raster
         Dim rimDup As RasterImageDef = New RasterImageDef
         ' Each path is copied in its own Try. A failure on one path still lets the other be
@@ -465,7 +465,7 @@ Public Class AllXPaths
         Catch
         End Try
         ' SetAt returns the copy's id, which the images are pointed at below.
-        Dim oodd As ObjectId = dirtyLayers.SetAt(newName, rimDup)
+        Dim copyId As ObjectId = imageDictionary.SetAt(newName, rimDup)
         tr.AddNewlyCreatedDBObject(rimDup, True)
 
 
@@ -478,7 +478,7 @@ Public Class AllXPaths
             ' ReferenceCount read that link, so without it they would not find these images under
             ' the new definition.
             rifriev.AssociateRasterDef(rimDup)
-            rifriev.ImageDefId = oodd
+            rifriev.ImageDefId = copyId
         Next
         ' The old definition is detached only after all its images have moved to the copy. The
         ' ByRef argument is then replaced so the caller holds the copy.
