@@ -395,12 +395,11 @@ Friend Class XrefEntry
       ' StringTable.GetString19(): the xref's layers in the host drawing. Layer errors are
       ' swallowed, but the transaction is still committed, so renames made before the error stay.
       If XrefName <> StringTable.GetString8() AndAlso record.Name <> XrefName Then
-        Dim xrefDb As Database = record.Database
         Dim oldName As String = record.Name
         record.Name = XrefName
         StatusMessage &= StringTable.GetString18()
-        If xrefDb IsNot Nothing Then
-          Dim drawing As New AcadDrawing(xrefDb, Commons1.NewTrans(record.Database))
+        If db IsNot Nothing Then
+          Dim drawing As New AcadDrawing(db, Commons1.NewTrans(record.Database))
           Using trans As Transaction = drawing.Transaction
             Try
               Dim layers As LayerTable = drawing.Layers(OpenMode.ForRead)
